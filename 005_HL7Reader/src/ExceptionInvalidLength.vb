@@ -1,0 +1,8 @@
+Public Class ExceptionInvalidLength
+    Inherits System.ApplicationException
+
+    Public Sub New(ByVal Message As String)
+        MyBase.New(Message)
+    End Sub
+
+End Class
