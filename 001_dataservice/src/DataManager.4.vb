@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On 
 
 Imports Entities
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Math
 
 

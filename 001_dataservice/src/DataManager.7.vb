@@ -1,6 +1,6 @@
 Imports System.Data
 Imports System.Math
-Imports System.Data.OleDb
+Imports OleDb
 Imports Entities
 Imports System.Web.Security
 Imports Microsoft.VisualBasic

@@ -1,6 +1,6 @@
 Option Strict Off
 
-Imports System.Data.OleDb
+Imports OleDb
 Imports Entities
 
 Partial Public Class DataManager

@@ -1,9 +1,9 @@
-Imports System.Data.OleDb
+Imports OleDb
 Imports dataservice.entities
 
 Partial Public Class DataManager
-    Public Shared m_con As System.Data.OleDb.OleDbConnection
-    Public Shared m_conPhinms As System.Data.OleDb.OleDbConnection
+    Public Shared m_con As OleDb.OleDbConnection
+    Public Shared m_conPhinms As OleDb.OleDbConnection
 
 #Region "Export Errors"
     Public Shared Event Exported As ExportedEventHandler

@@ -60,3 +60,37 @@ Public Enum autocodestatus
     Histology = 2
     SiteAndHistology = 3
 End Enum
+
+''' <summary>
+''' The kind of report a text row belongs to: 1 is an HL7 path report (obxcombinedtexts); any
+''' other value is a piped report row.
+''' </summary>
+Public Enum ReportType
+    Path = 1
+End Enum
+
+''' <summary>
+''' The processingstatus numbers of hl7messages as GetBatchInfo counts them.
+''' </summary>
+Public Enum hl7messageprocessingstatus
+    NeedsReview = 0
+    Complete = 1
+    Nonreportable = 3
+    Exported = 4
+    NotReportable = 5
+End Enum
+
+Partial Public Class DataManager
+    ''' <summary>
+    ''' The processingstatus numbers that the search compares, named as the search names them:
+    ''' the same numbers as processstatus.
+    ''' </summary>
+    Public Enum ProcessStatus
+        Review = Global.dataservice.processstatus.Review
+        Coded = Global.dataservice.processstatus.Complete
+        Consultation = Global.dataservice.processstatus.Consult
+        NonReportable = Global.dataservice.processstatus.Nonreportable
+        Followback = Global.dataservice.processstatus.Followback
+        Exempt = Global.dataservice.processstatus.Nonrelevant
+    End Enum
+End Class

@@ -998,7 +998,7 @@ nextloop:
         Loop
 
         test.EndParagraph()
-        Return test.a()
+        Return test.ToString()
     End Function
 
     Function GetHTMLString(ByVal ParsedText As String, ByVal NegatedTerms As String, Optional ByVal Positivecolor As String = "red", Optional ByVal negatedcolor As String = "blue") As String

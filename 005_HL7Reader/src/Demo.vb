@@ -12,7 +12,7 @@ Public Class Demo
     End Sub
 
     Dim MessageList
-    Dim objMapper As New DataMapper
+    Dim objMapper As New HL7Parser(g_OptionalColumn, g_maptable)
     Private objHL7Parser As HL7Parser
     Private currentmessage As Integer
     Private test As RTF
@@ -32,8 +32,8 @@ Public Class Demo
 
         ' A new document is started for each Test click. GetRTF appends to it for every message of
         ' the file.
-        test = New HL7Reader.RTF
-        para = New HL7Reader.RTFParagraph
+        test = New RTF
+        para = New RTFParagraph
 
         para.Justification = rtfJustify.Left        'left-align text
         para.LIndent = 400                          'left-indent 400 twips
@@ -207,7 +207,7 @@ Public Class Demo
 
         ' The whole accumulated document is assigned each time, so after the batch loop the box
         ' shows every message in order.
-        txtRept.Rtf = test.d()
+        txtRept.Rtf = test.ToString()
 
     End Function
 

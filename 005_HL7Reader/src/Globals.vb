@@ -253,6 +253,14 @@ Module globals
     End Enum
 
     ''' <summary>
+    ''' The tabs of the import window: the formatted path report first, then the raw HL7 text.
+    ''' </summary>
+    Public Enum TabIndex
+        PathReport = 0
+        Raw = 1
+    End Enum
+
+    ''' <summary>
     ''' Inside this module the bare name resolves to this enum, so the Entities type must be written
     ''' qualified, as for g_ExceptionHandler.
     ''' </summary>

@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 Imports System.Xml
 Imports System.Runtime.InteropServices
 Imports System.IO
-Imports System.Data.OleDb
+Imports OleDb
 ''' <summary>
 ''' Holds one parsed message as an XML tree in objXmlDocument. All lookup, count and write methods
 ''' read that tree, so NewParse, NewParseEx or LoadXML must run first.

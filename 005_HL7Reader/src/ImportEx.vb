@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports OleDb
 Imports Entities.dataview
 
 Public Class ImportEx
@@ -565,7 +565,7 @@ Public Class ImportEx
         End While
         r.Close()
 
-        Return rtf.d()
+        Return rtf.ToString()
     End Function
 
     Private Sub ImportEx_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize

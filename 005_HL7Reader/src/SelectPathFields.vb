@@ -1,6 +1,6 @@
 Option Explicit On 
 Imports Entities
-Imports System.Data.OleDb
+Imports OleDb
 
 Public Class SelectPathFields
     Dim dtSelectedFields As New DataTable

@@ -1,6 +1,6 @@
 Imports Microsoft.Office.Interop
 Imports Microsoft.VisualBasic.FileIO.FileSystem
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Data.SqlClient
 Imports System.Text
 Partial Public Class Workbench

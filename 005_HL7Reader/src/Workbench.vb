@@ -3,7 +3,7 @@ Option Explicit On
 Imports Microsoft.VisualBasic
 Imports System
 Imports System.Data
-Imports System.Data.OleDb
+Imports OleDb
 Imports Entities
 Imports HL7Reader.ViewNavigator
 Imports System.Windows.Forms

@@ -1,0 +1,6 @@
+''' <summary>
+''' Shows the abstractor's comment of the selected abstract.
+''' </summary>
+Public Class AbstractorComments
+
+End Class

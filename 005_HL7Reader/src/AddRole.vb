@@ -1,0 +1,3 @@
+Public Class AddRole
+
+End Class

@@ -1,0 +1,3 @@
+Public Class AddRoles
+
+End Class

@@ -1,0 +1,3 @@
+Public Class AddUser
+
+End Class

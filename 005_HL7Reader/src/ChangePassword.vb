@@ -1,0 +1,3 @@
+Public Class ChangePassword
+
+End Class

@@ -1,0 +1,3 @@
+Public Class Configuration
+
+End Class

@@ -1,0 +1,79 @@
+-- Counters and configuration
+CREATE TABLE baseid (msgid INTEGER, logid INTEGER, errorid INTEGER, absrefid INTEGER, importid INTEGER, obxid INTEGER, pathid INTEGER, roleid INTEGER, authorizationid INTEGER, searchtermscombinedid INTEGER, searchtermssiteid INTEGER, postnegationid INTEGER, prenegationid INTEGER, spmid INTEGER);
+CREATE TABLE preferences (filtercomplete INTEGER, filterreview INTEGER, filterconsult INTEGER, filterexported INTEGER, filternonreportable INTEGER, filternonrelevant INTEGER, optionalcolumn TEXT COLLATE NOCASE, pathreportnumberposition INTEGER, pathlabidposition INTEGER);
+CREATE TABLE dbversion (version TEXT COLLATE NOCASE);
+CREATE TABLE exceptionhandler (invalidsegment INTEGER, missingrequireddataitems INTEGER, invaliddatalength INTEGER, dataitemvalidation INTEGER, displaymessage INTEGER);
+CREATE TABLE passwordpolicy (strongpassword INTEGER, validationexpression TEXT COLLATE NOCASE, validationdescription TEXT COLLATE NOCASE, passwordhistory INTEGER, passwordchangedays INTEGER, forcechangepasswordafterfirstlogin INTEGER);
+CREATE TABLE validationrules (dataitem TEXT COLLATE NOCASE, validationfunction TEXT COLLATE NOCASE, functionparameter TEXT COLLATE NOCASE, itemusage TEXT COLLATE NOCASE);
+
+-- Security
+CREATE TABLE users (userid TEXT COLLATE NOCASE, name TEXT COLLATE NOCASE, passwordx TEXT COLLATE NOCASE, salt TEXT COLLATE NOCASE, logstatus INTEGER);
+CREATE TABLE userrole (userid TEXT COLLATE NOCASE, role INTEGER);
+CREATE TABLE role (roleid INTEGER, description TEXT COLLATE NOCASE);
+CREATE TABLE applicationauthorization (id INTEGER, role INTEGER, functionid INTEGER);
+CREATE TABLE "function" (code INTEGER, "function" TEXT COLLATE NOCASE);
+CREATE TABLE lockmessage (msgid INTEGER, userid TEXT COLLATE NOCASE);
+
+-- Messages, batches and logs
+CREATE TABLE hl7messages (msgid INTEGER, importid INTEGER, message TEXT COLLATE NOCASE, processingstatus INTEGER, status TEXT COLLATE NOCASE, exported INTEGER, type INTEGER, reportabilitystatus INTEGER, notes TEXT COLLATE NOCASE, totalcancerterms INTEGER, totalnegatedcancerterms INTEGER, siteautocoded INTEGER, histologyautocoded INTEGER, behaviorautocoded INTEGER, autocodingstatus INTEGER, userid TEXT COLLATE NOCASE, reviewdate TEXT COLLATE NOCASE);
+CREATE TABLE importlog (importid INTEGER, filename TEXT COLLATE NOCASE, labname TEXT COLLATE NOCASE, messagecount INTEGER, importdatetime TEXT COLLATE NOCASE, type INTEGER, status INTEGER, userid TEXT COLLATE NOCASE);
+CREATE TABLE errorslog (errorid INTEGER, msgid INTEGER, errormessage TEXT COLLATE NOCASE, stampdatetime TEXT COLLATE NOCASE, errorcode INTEGER, sendingfacility TEXT COLLATE NOCASE);
+CREATE TABLE errorcode (errcode INTEGER, description TEXT COLLATE NOCASE);
+CREATE TABLE useractionlog (logid INTEGER, actioncode INTEGER, userid TEXT COLLATE NOCASE, msgid INTEGER, absrefid INTEGER, datetimestamp TEXT COLLATE NOCASE, comment TEXT COLLATE NOCASE);
+CREATE TABLE reasonnonreportable (reason TEXT COLLATE NOCASE);
+
+-- Map-driven tables (HL7 segments and parsed piped reports): key columns, then the data columns the code reads by name; add one TEXT COLLATE NOCASE column per datafieldname of the datamap / pipedelimitedmap rows, each name in one segment table only
+CREATE TABLE msh (msgid INTEGER, pathlabid TEXT COLLATE NOCASE, messagecontrolid TEXT COLLATE NOCASE);
+CREATE TABLE pid (msgid INTEGER, namelast TEXT COLLATE NOCASE, namefirst TEXT COLLATE NOCASE, sex TEXT COLLATE NOCASE, birthdate TEXT COLLATE NOCASE, medicalrecordnumber TEXT COLLATE NOCASE, socialsecuritynumber TEXT COLLATE NOCASE, addratdxnostreet TEXT COLLATE NOCASE, addratdxcity TEXT COLLATE NOCASE, addratdxstate TEXT COLLATE NOCASE, addratdxpostalcode TEXT COLLATE NOCASE, race1 TEXT COLLATE NOCASE, ethnicgroup TEXT COLLATE NOCASE);
+CREATE TABLE pv1 (msgid INTEGER);
+CREATE TABLE orc (pathid INTEGER, msgid INTEGER, pathordfacilityname TEXT COLLATE NOCASE, pathordfacilitynumber TEXT COLLATE NOCASE);
+CREATE TABLE obr (pathid INTEGER, msgid INTEGER, pathreportnumber TEXT COLLATE NOCASE, pathdatespeccollection TEXT COLLATE NOCASE, specimenreceiveddatetime TEXT COLLATE NOCASE, resultschngdatetime TEXT COLLATE NOCASE, univserviceidentifier TEXT COLLATE NOCASE, pathordclientphyslicnum TEXT COLLATE NOCASE, pathordclientphyslastname TEXT COLLATE NOCASE, primarysurgeon TEXT COLLATE NOCASE, pathologistlicensenumber TEXT COLLATE NOCASE, pathologistlastname TEXT COLLATE NOCASE, pathologistfirstname TEXT COLLATE NOCASE, pathologistmiddlename TEXT COLLATE NOCASE);
+CREATE TABLE obx (obxid INTEGER, pathid INTEGER, msgid INTEGER, spmid INTEGER, valuetype TEXT COLLATE NOCASE, observationidentifier TEXT COLLATE NOCASE, observationidentifiertext TEXT COLLATE NOCASE, observationvaluecode TEXT COLLATE NOCASE, observationvaluetext TEXT COLLATE NOCASE);
+CREATE TABLE parsedpipedpathreport (msgid INTEGER, pathreportnumber TEXT COLLATE NOCASE, pathdatespeccollection TEXT COLLATE NOCASE, namelast TEXT COLLATE NOCASE, namefirst TEXT COLLATE NOCASE, sex TEXT COLLATE NOCASE, pathtextdiagnosis TEXT COLLATE NOCASE, pathclinicalhistory TEXT COLLATE NOCASE, pathnatureofspecimen TEXT COLLATE NOCASE, pathgrosspathology TEXT COLLATE NOCASE, pathmicropathology TEXT COLLATE NOCASE, pathfinaldiagnosis TEXT COLLATE NOCASE, pathcommentsection TEXT COLLATE NOCASE, pathsupplreports TEXT COLLATE NOCASE, textstaging TEXT COLLATE NOCASE, filterindexedtext TEXT COLLATE NOCASE, siteindexedtext TEXT COLLATE NOCASE, histologyindexedtext TEXT COLLATE NOCASE, negatedfilters TEXT COLLATE NOCASE, negatedsites TEXT COLLATE NOCASE, negatedhistologies TEXT COLLATE NOCASE);
+
+-- Report texts and abstracts
+CREATE TABLE obxcombinedtexts (pathid INTEGER, msgid INTEGER, spmid INTEGER, pathfinaldiagnosis TEXT COLLATE NOCASE, pathtextdiagnosis TEXT COLLATE NOCASE, pathclinicalhistory TEXT COLLATE NOCASE, pathnatureofspecimen TEXT COLLATE NOCASE, pathgrosspathology TEXT COLLATE NOCASE, pathmicropathology TEXT COLLATE NOCASE, pathcommentsection TEXT COLLATE NOCASE, pathsupplreports TEXT COLLATE NOCASE, pathfinaldiagnosis_html TEXT COLLATE NOCASE, pathtextdiagnosis_html TEXT COLLATE NOCASE, pathclinicalhistory_html TEXT COLLATE NOCASE, pathnatureofspecimen_html TEXT COLLATE NOCASE, pathgrosspathology_html TEXT COLLATE NOCASE, pathmicropathology_html TEXT COLLATE NOCASE, pathcommentsection_html TEXT COLLATE NOCASE, pathsupplreports_html TEXT COLLATE NOCASE, filterindexedtext TEXT COLLATE NOCASE, negatedfilters TEXT COLLATE NOCASE, searchtermid TEXT COLLATE NOCASE, siteindexedtext TEXT COLLATE NOCASE, histologyindexedtext TEXT COLLATE NOCASE, negatedsites TEXT COLLATE NOCASE, negatedhistologies TEXT COLLATE NOCASE);
+CREATE TABLE abstract (absrefid INTEGER, msgid INTEGER, abstract TEXT COLLATE NOCASE, comment TEXT COLLATE NOCASE, histology TEXT COLLATE NOCASE, site TEXT COLLATE NOCASE, behavior TEXT COLLATE NOCASE, grade TEXT COLLATE NOCASE, laterality TEXT COLLATE NOCASE);
+
+-- NAACCR layout, mapping and display
+CREATE TABLE naaccrtable (naaccr_item_no INTEGER, fieldname TEXT COLLATE NOCASE, description TEXT COLLATE NOCASE, prompting TEXT COLLATE NOCASE, promptingvalue TEXT COLLATE NOCASE, columnstart INTEGER, columnstop INTEGER, fieldlength INTEGER, justification TEXT COLLATE NOCASE);
+CREATE TABLE abstractfields (naaccr_item_no INTEGER, sequence INTEGER, section TEXT COLLATE NOCASE, defaultvalue TEXT COLLATE NOCASE, critical INTEGER, backcolor TEXT COLLATE NOCASE, forecolor TEXT COLLATE NOCASE, prompt TEXT COLLATE NOCASE);
+CREATE TABLE abstractsections (sectionname TEXT COLLATE NOCASE);
+CREATE TABLE DATAMAP_2_5_1 (mapid INTEGER, hl7segment TEXT COLLATE NOCASE, hl7element TEXT COLLATE NOCASE, seq INTEGER, hl7elementname TEXT COLLATE NOCASE, hl7datatype TEXT COLLATE NOCASE, datafieldname TEXT COLLATE NOCASE, datatablename TEXT COLLATE NOCASE, fieldlength INTEGER, fieldselection TEXT COLLATE NOCASE, naaccritemno TEXT COLLATE NOCASE, naaccritemname TEXT COLLATE NOCASE, naaccrdefault TEXT COLLATE NOCASE, print INTEGER, conversion TEXT COLLATE NOCASE, itemusage TEXT COLLATE NOCASE);
+CREATE TABLE DATAMAP (mapid INTEGER, hl7segment TEXT COLLATE NOCASE, hl7element TEXT COLLATE NOCASE, seq INTEGER, hl7elementname TEXT COLLATE NOCASE, hl7datatype TEXT COLLATE NOCASE, datafieldname TEXT COLLATE NOCASE, datatablename TEXT COLLATE NOCASE, fieldlength INTEGER, fieldselection TEXT COLLATE NOCASE, naaccritemno TEXT COLLATE NOCASE, naaccritemname TEXT COLLATE NOCASE, naaccrdefault TEXT COLLATE NOCASE, print INTEGER, conversion TEXT COLLATE NOCASE, itemusage TEXT COLLATE NOCASE);
+CREATE TABLE pipedelimitedmap (naaccr_item_no INTEGER, naaccritemname TEXT COLLATE NOCASE, sequence INTEGER, datafieldname TEXT COLLATE NOCASE, datatype TEXT COLLATE NOCASE, fieldlength INTEGER, conversion TEXT COLLATE NOCASE);
+CREATE TABLE pipepathdisplay (pipesequence INTEGER, displaysequence INTEGER);
+CREATE TABLE reportelements (dataelement TEXT COLLATE NOCASE);
+CREATE TABLE obxtextmap (obxtext TEXT COLLATE NOCASE, naaccrtext INTEGER);
+CREATE TABLE rpsites (value TEXT COLLATE NOCASE, label TEXT COLLATE NOCASE);
+CREATE TABLE histology3 (value TEXT COLLATE NOCASE, label TEXT COLLATE NOCASE);
+
+-- Search terms, negation and autocoding
+CREATE TABLE search_terms_combined (emarcid INTEGER, naaccr_term_type INTEGER, searchterm TEXT COLLATE NOCASE, histology_code TEXT COLLATE NOCASE, histology TEXT COLLATE NOCASE, behavior TEXT COLLATE NOCASE, length INTEGER, emarc_filtering INTEGER, registry_filtering INTEGER, emarc_reportability INTEGER, registry_reportability INTEGER);
+CREATE TABLE search_terms_sites (emarcid INTEGER, searchterm TEXT COLLATE NOCASE, sitecode TEXT COLLATE NOCASE, length INTEGER);
+CREATE TABLE searchterms (id INTEGER, searchterm TEXT COLLATE NOCASE, histology TEXT COLLATE NOCASE, site TEXT COLLATE NOCASE, category TEXT COLLATE NOCASE, length INTEGER);
+CREATE TABLE prenegation (id INTEGER, term TEXT COLLATE NOCASE, length INTEGER);
+CREATE TABLE postnegation (id INTEGER, term TEXT COLLATE NOCASE, length INTEGER);
+CREATE TABLE sitenegation (id INTEGER, term TEXT COLLATE NOCASE, length INTEGER);
+CREATE TABLE behaviorautocode (id INTEGER, searchterm TEXT COLLATE NOCASE, code INTEGER, length INTEGER);
+CREATE TABLE brain_terms (id INTEGER, searchterm TEXT COLLATE NOCASE, icdo3code TEXT COLLATE NOCASE);
+CREATE TABLE skin_histology (id INTEGER, histology TEXT COLLATE NOCASE);
+CREATE TABLE skin_site_nonreportable (site TEXT COLLATE NOCASE);
+CREATE TABLE siteconfirmation (confirmingterm TEXT COLLATE NOCASE);
+CREATE TABLE bb_histo_pairs (histo_pairs_low INTEGER, histo_pairs_high INTEGER, histo_pairs_preferred INTEGER);
+CREATE TABLE general_histo_pairs (histo_pairs_low INTEGER, histo_pairs_high INTEGER, histo_pairs_preferred INTEGER);
+CREATE TABLE sitepairs (site_pair_low TEXT COLLATE NOCASE, site_pair_high TEXT COLLATE NOCASE, site_pair_preferred TEXT COLLATE NOCASE);
+
+-- Seed rows
+INSERT INTO baseid (msgid, logid, errorid, absrefid, importid, obxid, pathid, roleid, authorizationid, searchtermscombinedid, searchtermssiteid, postnegationid, prenegationid, spmid) VALUES (1, 1, 1, 1, 1, 1, 1, 4, 200, 10000, 10000, 1000, 1000, 1);
+INSERT INTO preferences (filtercomplete, filterreview, filterconsult, filterexported, filternonreportable, filternonrelevant, optionalcolumn, pathreportnumberposition, pathlabidposition) VALUES (1, 1, 1, 1, 1, 1, 'itemusage', 6651, 6666);
+INSERT INTO dbversion (version) VALUES ('4.00.01');
+INSERT INTO exceptionhandler (invalidsegment, missingrequireddataitems, invaliddatalength, dataitemvalidation, displaymessage) VALUES (2, 3, 5, 4, 0);
+INSERT INTO passwordpolicy (strongpassword, validationexpression, validationdescription, passwordhistory, passwordchangedays, forcechangepasswordafterfirstlogin) VALUES (0, '', '', 0, 0, 0);
+INSERT INTO errorcode (errcode, description) VALUES (1, 'Invalid data item'), (2, 'Missing required data item'), (3, 'Invalid data length'), (4, 'Invalid message structure');
+INSERT INTO role (roleid, description) VALUES (1, 'Coder'), (2, 'Administrator'), (3, 'System Administrator');
+INSERT INTO "function" (code, "function") VALUES (1, 'Import HL7 Files'), (2, 'Import Pipe Delimited Files'), (3, 'Poll Message Queue'), (4, 'View Message Queue'), (5, 'Test HL7 Messages'), (6, 'Test Pipe Delimited Files'), (7, 'Open Batches'), (8, 'Export Abstracts'), (9, 'Global Search'), (10, 'Review Consults'), (11, 'Manage Import Batches'), (12, 'View Audit Log'), (13, 'User Maintenance'), (14, 'Database and Message Queue Settings'), (15, 'Report Filtering and Autocoding Settings'), (16, 'Miscellaneous Settings'), (17, 'Setup Abstract Display'), (18, 'Setup HL7 Path Display'), (19, 'Setup Pipe Path Display'), (20, 'Query Search Terms'), (21, 'Update Search Terms'), (24, 'Query Negation Terms'), (25, 'Update Negation Terms'), (28, 'Change Own Password'), (29, 'Role Maintenance'), (30, 'Manage Password Policy'), (33, 'Manage Data Validation'), (34, 'Manage Error Handling'), (35, 'Remove All Nonreportables'), (36, 'Manage Roles');
+INSERT INTO applicationauthorization (id, role, functionid) SELECT code, 3, code FROM "function";
+INSERT INTO applicationauthorization (id, role, functionid) SELECT code + 100, 2, code FROM "function";
+INSERT INTO users (userid, name, passwordx, salt, logstatus) VALUES ('admin', 'Administrator', '096A00F8B0064DE46369F727EE91FD8A69807E9B', 'W8ItYVjS', 0);
+INSERT INTO userrole (userid, role) VALUES ('admin', 2), ('admin', 3);

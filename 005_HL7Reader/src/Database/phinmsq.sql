@@ -1,0 +1,2 @@
+-- Message queue
+CREATE TABLE workerqueue (recordid INTEGER PRIMARY KEY, messageid TEXT COLLATE NOCASE, payloadname TEXT COLLATE NOCASE, localfilename TEXT COLLATE NOCASE, service TEXT COLLATE NOCASE, action TEXT COLLATE NOCASE, arguments TEXT COLLATE NOCASE, frompartyid TEXT COLLATE NOCASE, messagerecipient TEXT COLLATE NOCASE, errorcode TEXT COLLATE NOCASE, errormessage TEXT COLLATE NOCASE, encryption TEXT COLLATE NOCASE, applicationstatus TEXT COLLATE NOCASE, receivedtime TEXT COLLATE NOCASE, lastupdatetime TEXT COLLATE NOCASE, payloadtextcontent TEXT COLLATE NOCASE);

@@ -1,0 +1,3 @@
+Public Class DeleteBatch
+
+End Class

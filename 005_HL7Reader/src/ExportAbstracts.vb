@@ -1,0 +1,3 @@
+Public Class ExportAbstracts
+
+End Class

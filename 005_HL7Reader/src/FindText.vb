@@ -1,0 +1,3 @@
+Public Class FindText
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ImportPipedFile
+
+End Class

@@ -1,0 +1,3 @@
+Public Class ManageBatches
+
+End Class

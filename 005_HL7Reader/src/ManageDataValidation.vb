@@ -1,0 +1,3 @@
+Public Class ManageDataValidation
+
+End Class

@@ -1,0 +1,3 @@
+Public Class RTFTableTest
+
+End Class

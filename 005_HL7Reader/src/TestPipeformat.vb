@@ -1,0 +1,3 @@
+Public Class TestPipeformat
+
+End Class

@@ -1,0 +1,12 @@
+#!/usr/bin/env bash
+# Starts the program: builds it, makes its databases from the shipped SQL when they are absent,
+# and runs it under Mono (under Xvfb where there is no display). Arguments go to the program.
+set -e
+root="$(cd "$(dirname "$0")" && pwd)"
+dotnet build "$root/005_HL7Reader/src/HL7Reader.vbproj" -nologo -v q
+out="$root/005_HL7Reader/src/bin/Debug/net48"
+[ -f "$out/emarc.db" ] || sqlite3 "$out/emarc.db" < "$root/005_HL7Reader/src/Database/emarc.sql"
+[ -f "$out/phinmsq.db" ] || sqlite3 "$out/phinmsq.db" < "$root/005_HL7Reader/src/Database/phinmsq.sql"
+export MONO_IOMAP=all
+if [ -n "$DISPLAY" ]; then exec mono "$out/HL7Reader.exe" "$@"; fi
+exec xvfb-run -a mono "$out/HL7Reader.exe" "$@"
