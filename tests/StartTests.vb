@@ -8,13 +8,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub TheAdministratorLogsInAndTheProgramInitializes()
-        Dim config As String = IO.Path.Combine(Windows.Forms.Application.StartupPath, "myconfig.cfg")
-        IO.File.WriteAllLines(config, New String() {
-            "dbtype=MSACCESS",
-            "dbconnectionstring=Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & TestDatabase.Create("emarc.sql"),
-            "queueconnectionstring=Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & TestDatabase.Create("phinmsq.sql")})
-        NegEx.configoption.Initialize(config)
-        globals.OpenDBConnection()
+        TestDatabase.Configure()
 
         Assert.False(globals.DataService.Login("admin", "not the password"))
         Assert.True(globals.DataService.Login("admin", "admin123"))

@@ -1175,7 +1175,7 @@ L3:
         Dim Dtable As New DataTable
         Dim findsegment As String
         Dim sendingapp As String
-        WriteRecord = False
+        WriteRecord = True
 
         msh10 = objHL7Parser.GetDataElementValue("MSH.10", 1, 1, 1, "", "")
         sendingapp = objHL7Parser.GetDataElementValue("MSH.4", 1, 1, 1, "", "")
@@ -1196,7 +1196,7 @@ L3:
             ' g_ExceptionHandler.MissingRequiredDataItem: 1 aborts the batch, 2 skips the message,
             ' and 3 leaves the field blank.
             If ((objHL7Parser.ItemValueErr <> "") Or (itemvalue = "")) And (maptable.Rows(j)("NAACCROptionality") = "R" Or maptable.Rows(j)("NAACCROptionality") = "R*") Then
-                WriteRecord = True
+                WriteRecord = False
                 Dim error_message As String
                 If itemvalue = "" Then
                     error_message = "Missing required data item " & maptable.Rows(j)("HL7Element")

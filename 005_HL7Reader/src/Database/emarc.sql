@@ -77,3 +77,73 @@ INSERT INTO applicationauthorization (id, role, functionid) SELECT code, 3, code
 INSERT INTO applicationauthorization (id, role, functionid) SELECT code + 100, 2, code FROM "function";
 INSERT INTO users (userid, name, passwordx, salt, logstatus) VALUES ('admin', 'Administrator', '096A00F8B0064DE46369F727EE91FD8A69807E9B', 'W8ItYVjS', 0);
 INSERT INTO userrole (userid, role) VALUES ('admin', 2), ('admin', 3);
+
+-- Import of HL7 ORU reports: data map, NAACCR layout, printed elements, validation, search and negation terms, autocoding tables
+INSERT INTO DATAMAP_2_5_1 (mapid, hl7segment, hl7element, seq, hl7elementname, hl7datatype, datafieldname, datatablename, fieldlength, fieldselection, naaccritemno, naaccritemname, naaccrdefault, print, conversion, itemusage) VALUES
+ (1, 'MSH', 'MSH.4', 1, 'Sending Facility', 'HD', 'pathlabid', 'MSH', 60, '', '', 'Sending Facility', '', 1, '', 'R'),
+ (2, 'MSH', 'MSH.10', 1, 'Message Control ID', 'ST', 'messagecontrolid', 'MSH', 50, '', '', 'Message Control ID', '', 1, '', 'R'),
+ (3, 'PID', 'PID.3.1', 1, 'Medical Record Number', 'CX', 'medicalrecordnumber', 'PID', 11, '', '2300', 'Medical Record Number', '', 1, '', 'RE'),
+ (4, 'PID', 'PID.5.1', 1, 'Patient Last Name', 'XPN', 'namelast', 'PID', 40, '', '2230', 'Name--Last', '', 1, '', 'R'),
+ (5, 'PID', 'PID.5.2', 1, 'Patient First Name', 'XPN', 'namefirst', 'PID', 40, '', '2240', 'Name--First', '', 1, '', 'RE'),
+ (6, 'PID', 'PID.7', 1, 'Date of Birth', 'TS', 'birthdate', 'PID', 8, '', '240', 'Birth Date', '', 1, 'NAACCRDATE', 'R'),
+ (7, 'PID', 'PID.8', 1, 'Sex', 'IS', 'sex', 'PID', 1, '', '220', 'Sex', '', 1, 'LOOKUP("sexcodes")', 'RE'),
+ (8, 'PID', 'PID.11.1', 1, 'Street Address', 'XAD', 'addratdxnostreet', 'PID', 60, '', '2330', 'Addr at DX--No & Street', '', 1, '', 'RE'),
+ (9, 'PID', 'PID.11.3', 1, 'City', 'XAD', 'addratdxcity', 'PID', 50, '', '70', 'Addr at DX--City', '', 1, '', 'RE'),
+ (10, 'PID', 'PID.11.4', 1, 'State', 'XAD', 'addratdxstate', 'PID', 2, '', '80', 'Addr at DX--State', '', 1, '', 'RE'),
+ (11, 'PID', 'PID.11.5', 1, 'Postal Code', 'XAD', 'addratdxpostalcode', 'PID', 9, '', '100', 'Addr at DX--Postal Code', '', 1, '', 'RE'),
+ (12, 'PID', 'PID.19', 1, 'Social Security Number', 'ST', 'socialsecuritynumber', 'PID', 9, '', '2320', 'Social Security Number', '', 1, '', 'RE'),
+ (13, 'ORC', 'ORC.21.1', 1, 'Ordering Facility Name', 'XON', 'pathordfacilityname', 'ORC', 60, '', '', 'Ordering Facility Name', '', 1, '', 'RE'),
+ (14, 'ORC', 'ORC.21.10', 1, 'Ordering Facility Number', 'XON', 'pathordfacilitynumber', 'ORC', 10, '', '', 'Ordering Facility Number', '', 1, '', 'RE'),
+ (15, 'OBR', 'OBR.3.1', 1, 'Path Report Number', 'EI', 'pathreportnumber', 'OBR', 20, '', '7090', 'Path Report Number', '', 1, '', 'R'),
+ (16, 'OBR', 'OBR.4.2', 1, 'Universal Service Identifier', 'CWE', 'univserviceidentifier', 'OBR', 60, '', '', 'Universal Service Identifier', '', 1, '', 'RE'),
+ (17, 'OBR', 'OBR.7', 1, 'Specimen Collection Date', 'TS', 'pathdatespeccollection', 'OBR', 14, '', '7320', 'Path Date Spec Collection', '', 1, '', 'R'),
+ (18, 'OBR', 'OBR.14', 1, 'Specimen Received Date', 'TS', 'specimenreceiveddatetime', 'OBR', 14, '', '', 'Specimen Received Date', '', 1, '', 'RE'),
+ (19, 'OBR', 'OBR.22', 1, 'Report Date', 'TS', 'resultschngdatetime', 'OBR', 14, '', '', 'Report Date', '', 1, '', 'RE'),
+ (20, 'OBX', 'OBX.2', 1, 'Value Type', 'ID', 'valuetype', 'OBX', 3, '', '', 'Value Type', '', 0, '', 'R'),
+ (21, 'OBX', 'OBX.3.1', 1, 'Observation Identifier', 'CWE', 'observationidentifier', 'OBX', 20, '', '', 'Observation Identifier', '', 0, '', 'R'),
+ (22, 'OBX', 'OBX.3.2', 1, 'Observation Name', 'CWE', 'observationidentifiertext', 'OBX', 100, '', '', 'Observation Name', '', 0, '', 'RE'),
+ (23, 'OBX', 'OBX.5', 1, 'Observation Value', 'TX', 'observationvaluetext', 'OBX', 4000, '', '', 'Observation Value', '', 0, '', 'RE');
+INSERT INTO DATAMAP SELECT * FROM DATAMAP_2_5_1;
+CREATE TABLE sexcodes (hl7code TEXT COLLATE NOCASE, naaccrcode TEXT COLLATE NOCASE);
+INSERT INTO sexcodes VALUES ('M', '1'), ('F', '2'), ('O', '3'), ('U', '9');
+INSERT INTO naaccrtable (naaccr_item_no, fieldname, description, prompting, promptingvalue, columnstart, columnstop, fieldlength, justification) VALUES
+ (70, 'addratdxcity', 'Addr at DX--City', 'F', '', 150, 169, 20, 'L'),
+ (80, 'addratdxstate', 'Addr at DX--State', 'F', '', 170, 171, 2, 'L'),
+ (100, 'addratdxpostalcode', 'Addr at DX--Postal Code', 'F', '', 172, 180, 9, 'L'),
+ (220, 'sex', 'Sex', 'F', '', 225, 225, 1, 'L'),
+ (240, 'birthdate', 'Birth Date', 'F', '', 230, 237, 8, 'L'),
+ (400, 'primarysite', 'Primary Site', 'F', 'rpsites', 291, 294, 4, 'L'),
+ (410, 'laterality', 'Laterality', 'F', '', 295, 295, 1, 'L'),
+ (522, 'histology', 'Histologic Type ICD-O-3', 'F', 'histology3', 301, 304, 4, 'L'),
+ (523, 'behavior', 'Behavior Code ICD-O-3', 'F', '', 305, 305, 1, 'L'),
+ (440, 'grade', 'Grade', 'F', '', 306, 306, 1, 'L'),
+ (2230, 'namelast', 'Name--Last', 'F', '', 2000, 2024, 25, 'L'),
+ (2240, 'namefirst', 'Name--First', 'F', '', 2025, 2038, 14, 'L'),
+ (2300, 'medicalrecordnumber', 'Medical Record Number', 'F', '', 2100, 2110, 11, 'L'),
+ (2320, 'socialsecuritynumber', 'Social Security Number', 'F', '', 2111, 2119, 9, 'L'),
+ (2330, 'addratdxnostreet', 'Addr at DX--No & Street', 'F', '', 2120, 2179, 60, 'L'),
+ (7090, 'pathreportnumber', 'Path Report Number', 'F', '', 6651, 6665, 15, 'L'),
+ (7320, 'pathdatespeccollection', 'Path Date Spec Collection', 'F', '', 6681, 6694, 14, 'L');
+INSERT INTO reportelements (dataelement) VALUES ('MSH.4'), ('PID.3.1'), ('PID.5.1'), ('PID.5.2'), ('PID.7'), ('PID.8'), ('PID.11.3'), ('PID.11.4'), ('ORC.21.1'), ('OBR.3.1'), ('OBR.7'), ('OBR.14');
+INSERT INTO validationrules (dataitem, validationfunction, functionparameter, itemusage) VALUES ('PID.7', 'ISPRIORDATE', '', 'R');
+INSERT INTO search_terms_combined (emarcid, naaccr_term_type, searchterm, histology_code, histology, behavior, length, emarc_filtering, registry_filtering, emarc_reportability, registry_reportability) VALUES
+ (1, 99999, 'adenocarcinoma', '8140', '8140', '3', 14, 1, 1, 1, 1),
+ (2, 99999, 'carcinoma', '8010', '8010', '3', 9, 1, 1, 1, 1),
+ (3, 99999, 'ductal carcinoma', '8500', '8500', '3', 16, 1, 1, 1, 1),
+ (4, 99999, 'squamous cell carcinoma', '8070', '8070', '3', 23, 1, 1, 1, 1),
+ (5, 99999, 'melanoma', '8720', '8720', '3', 8, 1, 1, 1, 1),
+ (6, 99999, 'lymphoma', '9590', '9590', '3', 8, 1, 1, 1, 1),
+ (7, 99999, 'malignancy', '', NULL, '', 10, 1, 1, 1, 1),
+ (8, 99999, 'cancer', '8000', '8000', '3', 6, 1, 1, 1, 1);
+INSERT INTO search_terms_sites (emarcid, searchterm, sitecode, length) VALUES
+ (1, 'breast', 'C509', 6), (2, 'lung', 'C349', 4), (3, 'colon', 'C189', 5), (4, 'prostate', 'C619', 8), (5, 'skin', 'C449', 4), (6, 'brain', 'C719', 5);
+INSERT INTO prenegation (id, term, length) VALUES (1, 'no evidence of', 14), (2, 'negative for', 12), (3, 'free of', 7), (4, 'without', 7), (5, 'no', 2);
+INSERT INTO postnegation (id, term, length) VALUES (1, 'ruled out', 9), (2, 'is not seen', 11), (3, 'is negative', 11);
+INSERT INTO behaviorautocode (id, searchterm, code, length) VALUES (1, 'in situ', 2, 7), (2, 'invasive', 3, 8), (3, 'metastatic', 3, 10);
+INSERT INTO brain_terms (id, searchterm, icdo3code) VALUES (1, 'brain', 'C719');
+INSERT INTO skin_histology (id, histology) VALUES (1, '8070'), (2, '8090');
+INSERT INTO skin_site_nonreportable (site) VALUES ('C449');
+INSERT INTO siteconfirmation (confirmingterm) VALUES ('primary');
+INSERT INTO general_histo_pairs (histo_pairs_low, histo_pairs_high, histo_pairs_preferred) VALUES (8010, 8140, 8140), (8010, 8500, 8500), (8140, 8500, 8500), (8000, 8010, 8010), (8000, 8140, 8140);
+INSERT INTO bb_histo_pairs (histo_pairs_low, histo_pairs_high, histo_pairs_preferred) VALUES (94003, 94403, 94403);
+INSERT INTO sitepairs (site_pair_low, site_pair_high, site_pair_preferred) VALUES ('C189', 'C509', 'C509');

@@ -1,0 +1,70 @@
+Imports HL7Reader
+
+''' <summary>
+''' The import of an HL7 batch through Process.Import as the menu runs it, on the sample file
+''' tests/data/reports.hl7: a breast adenocarcinoma, a negated lung carcinoma, and a colon
+''' adenocarcinoma whose last name (PID.5.1, required) is missing.
+''' </summary>
+Public Class ImportTests
+
+    Private Shared ReadOnly Sample As String = IO.Path.Combine(TestDatabase.Folder, "data", "reports.hl7")
+
+    Private Shared Function Value(ByVal sql As String) As String
+        Return Convert.ToString(TestDatabase.Scalar(globals.g_con, sql))
+    End Function
+
+    <Fact>
+    Public Sub ImportStoresTheBatchWithReportabilityCodesAndErrors()
+        TestDatabase.StartProgram("searchterms=Mark", "Autocode=yes", "IgnorePunctuationForSearch=yes",
+            "text_sections_to_search=PathFinalDiagnosis", "texts_for_autocode=PathFinalDiagnosis")
+
+        Dim ok As Boolean = Process.Import(Sample, True)
+
+        Assert.True(ok, Value("select comment from useractionlog where actioncode = 1002"))
+        Assert.Equal("3", Value("select messagecount from importlog"))
+        Assert.Equal("3", Value("select count(*) from hl7messages"))
+        Dim breast As String = "(select msgid from obr where pathreportnumber = 'SP26-0001')"
+        Assert.Equal("1", Value("select reportabilitystatus from hl7messages where msgid = " & breast))
+        Assert.Equal("C509", Value("select site from abstract where msgid = " & breast))
+        Assert.Equal("8140", Value("select histology from abstract where msgid = " & breast))
+        Assert.Equal("3", Value("select reportabilitystatus from hl7messages where msgid = (select msgid from obr where pathreportnumber = 'SP26-0002')"))
+        Assert.Equal("Missing required data item PID.5.1", Value("select errormessage from errorslog where errorcode = 2 and msgid = (select msgid from obr where pathreportnumber = 'SP26-0003')"))
+    End Sub
+End Class
+
+''' <summary>
+''' NegEx's rules as the import uses them: a negation phrase negates a cancer term within its word
+''' window only; a message that breaks a saved validation rule is logged, and skipped when the
+''' error handling says so.
+''' </summary>
+Public Class ImportRulesTests
+
+    <Fact>
+    Public Sub NegationReachesOnlyTermsWithinItsWindow()
+        TestDatabase.StartProgram("Prenegcount=3", "Postnegcount=3")
+
+        Assert.Equal(0, Process.HasNonnegatedCancerTerms("Margins: negative for carcinoma.", False))
+        Const FiveWordsOn As String = "Margins: negative for atypia, dysplasia or invasive carcinoma."
+        Assert.Equal(1, Process.HasNonnegatedCancerTerms(FiveWordsOn, False))
+        globals.g_oNegEx.PrenegDistance = 7
+        Assert.Equal(0, Process.HasNonnegatedCancerTerms(FiveWordsOn, False))
+        Assert.Equal(0, Process.HasNonnegatedCancerTerms("Carcinoma is not seen.", False))
+        Assert.Equal(1, Process.HasNonnegatedCancerTerms("Lymphoma.", False))
+    End Sub
+
+    <Fact>
+    Public Sub AMessageBreakingAValidationRuleIsLoggedAndSkipped()
+        TestDatabase.Configure("searchterms=Mark")
+        TestDatabase.Scalar(globals.g_con, "update exceptionhandler set dataitemvalidation = 2")
+        globals.g_UserID = "admin"
+        globals.Initialize()
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, IO.File.ReadAllText(IO.Path.Combine(TestDatabase.Folder, "data", "reports.hl7")).Replace("19600512", "20991231"))
+
+        Assert.True(Process.Import(file, True))
+
+        Assert.StartsWith("ISPRIORDATE:PID.7 value = 20991231 is not prior to", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select errormessage from errorslog where errorcode = 1")))
+        Assert.Equal(0L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr where pathreportnumber = 'SP26-0001'")))
+        Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr where pathreportnumber = 'SP26-0002'")))
+    End Sub
+End Class
