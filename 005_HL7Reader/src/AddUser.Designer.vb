@@ -21,17 +21,114 @@ Partial Class AddUser
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
+        Me.lblName = New System.Windows.Forms.Label()
+        Me.txtName = New System.Windows.Forms.TextBox()
+        Me.lblUserID = New System.Windows.Forms.Label()
+        Me.txtUserID = New System.Windows.Forms.TextBox()
+        Me.lblPassword = New System.Windows.Forms.Label()
+        Me.txtPassword = New System.Windows.Forms.TextBox()
+        Me.btnOK = New System.Windows.Forms.Button()
+        Me.btnCancel = New System.Windows.Forms.Button()
         Me.SuspendLayout()
+        '
+        'lblName
+        '
+        Me.lblName.Location = New System.Drawing.Point(12, 15)
+        Me.lblName.Name = "lblName"
+        Me.lblName.Size = New System.Drawing.Size(60, 13)
+        Me.lblName.TabIndex = 0
+        Me.lblName.Text = "Name"
+        Me.lblName.AutoSize = True
+        '
+        'txtName
+        '
+        Me.txtName.Location = New System.Drawing.Point(90, 12)
+        Me.txtName.Name = "txtName"
+        Me.txtName.Size = New System.Drawing.Size(190, 20)
+        Me.txtName.TabIndex = 1
+        '
+        'lblUserID
+        '
+        Me.lblUserID.Location = New System.Drawing.Point(12, 45)
+        Me.lblUserID.Name = "lblUserID"
+        Me.lblUserID.Size = New System.Drawing.Size(60, 13)
+        Me.lblUserID.TabIndex = 2
+        Me.lblUserID.Text = "User ID"
+        Me.lblUserID.AutoSize = True
+        '
+        'txtUserID
+        '
+        Me.txtUserID.Location = New System.Drawing.Point(90, 42)
+        Me.txtUserID.Name = "txtUserID"
+        Me.txtUserID.Size = New System.Drawing.Size(190, 20)
+        Me.txtUserID.TabIndex = 3
+        '
+        'lblPassword
+        '
+        Me.lblPassword.Location = New System.Drawing.Point(12, 75)
+        Me.lblPassword.Name = "lblPassword"
+        Me.lblPassword.Size = New System.Drawing.Size(60, 13)
+        Me.lblPassword.TabIndex = 4
+        Me.lblPassword.Text = "Password"
+        Me.lblPassword.AutoSize = True
+        '
+        'txtPassword
+        '
+        Me.txtPassword.Location = New System.Drawing.Point(90, 72)
+        Me.txtPassword.Name = "txtPassword"
+        Me.txtPassword.Size = New System.Drawing.Size(190, 20)
+        Me.txtPassword.TabIndex = 5
+        Me.txtPassword.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
+        '
+        'btnOK
+        '
+        Me.btnOK.Location = New System.Drawing.Point(124, 110)
+        Me.btnOK.Name = "btnOK"
+        Me.btnOK.Size = New System.Drawing.Size(75, 23)
+        Me.btnOK.TabIndex = 6
+        Me.btnOK.Text = "OK"
+        Me.btnOK.UseVisualStyleBackColor = True
+        '
+        'btnCancel
+        '
+        Me.btnCancel.Location = New System.Drawing.Point(205, 110)
+        Me.btnCancel.Name = "btnCancel"
+        Me.btnCancel.Size = New System.Drawing.Size(75, 23)
+        Me.btnCancel.TabIndex = 7
+        Me.btnCancel.Text = "Cancel"
+        Me.btnCancel.UseVisualStyleBackColor = True
         '
         'AddUser
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(400, 300)
+        Me.ClientSize = New System.Drawing.Size(300, 145)
+        Me.Controls.Add(Me.lblName)
+        Me.Controls.Add(Me.txtName)
+        Me.Controls.Add(Me.lblUserID)
+        Me.Controls.Add(Me.txtUserID)
+        Me.Controls.Add(Me.lblPassword)
+        Me.Controls.Add(Me.txtPassword)
+        Me.Controls.Add(Me.btnOK)
+        Me.Controls.Add(Me.btnCancel)
+        Me.AcceptButton = Me.btnOK
+        Me.CancelButton = Me.btnCancel
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Name = "AddUser"
         Me.Text = "Add User"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
+    Friend WithEvents lblName As System.Windows.Forms.Label
+    Friend WithEvents txtName As System.Windows.Forms.TextBox
+    Friend WithEvents lblUserID As System.Windows.Forms.Label
+    Friend WithEvents txtUserID As System.Windows.Forms.TextBox
+    Friend WithEvents lblPassword As System.Windows.Forms.Label
+    Friend WithEvents txtPassword As System.Windows.Forms.TextBox
+    Friend WithEvents btnOK As System.Windows.Forms.Button
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
 End Class

@@ -130,6 +130,8 @@ Public Class User
 
         My.Forms.AddRoles.Tag = lstUsers.SelectedItem.value
         My.Forms.AddRoles.ShowDialog()
+        ' Show the selected user's roles as they now are.
+        lstUsers_SelectedIndexChanged(sender, e)
     End Sub
 
 
