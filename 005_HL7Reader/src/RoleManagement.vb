@@ -64,6 +64,12 @@ Public Class RoleManagement
         End If
     End Sub
 
+    Private Sub lstAuthorizations_ItemCheck(ByVal sender As Object, ByVal e As ItemCheckEventArgs) Handles lstAuthorizations.ItemCheck
+        ' Under Mono a click still ticks a box when SelectionMode is None, so a click on a
+        ' built-in role's box is undone here.
+        If lstAuthorizations.SelectionMode = SelectionMode.None AndAlso lstAuthorizations.Focused Then e.NewValue = e.CurrentValue
+    End Sub
+
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Dispose()
     End Sub
