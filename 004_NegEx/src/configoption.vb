@@ -4,8 +4,10 @@
 ''' </summary>
 Public Module configoption
     Private m_options As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Private m_file As String
 
     Public Sub Initialize(ByVal ConfigFile As String)
+        m_file = ConfigFile
         m_options.Clear()
         For Each line As String In IO.File.ReadAllLines(ConfigFile)
             Dim i As Integer = line.IndexOf("="c)
@@ -18,4 +20,19 @@ Public Module configoption
         m_options.TryGetValue(Name, value)
         Return value
     End Function
+
+    ''' <summary>
+    ''' Sets the options given and writes every option back, one "name=value" a line, to the file
+    ''' that Initialize read; comment lines are not kept. An option already read keeps the case of its name.
+    ''' </summary>
+    Public Sub SaveOptions(ByVal Options As Dictionary(Of String, String))
+        For Each o As KeyValuePair(Of String, String) In Options
+            m_options(o.Key) = o.Value
+        Next
+        Dim lines As New List(Of String)
+        For Each o As KeyValuePair(Of String, String) In m_options
+            lines.Add(o.Key & "=" & o.Value)
+        Next
+        IO.File.WriteAllLines(m_file, lines.ToArray)
+    End Sub
 End Module
