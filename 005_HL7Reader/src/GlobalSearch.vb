@@ -53,7 +53,7 @@ Public Class GlobalSearch
         dtcriteria.Rows.Add(drcriteria)
 
         drcriteria = dtcriteria.NewRow
-        drcriteria("Field") = "ImportDateTime"
+        drcriteria("Field") = "replace(ImportDateTime,'-','')"
         drcriteria("SearchType") = 6
         drcriteria("Value1") = txtDateRecvd1.Text
         drcriteria("Value2") = txtDateRecvd2.Text
@@ -80,7 +80,7 @@ Public Class GlobalSearch
 
 
         drcriteria = dtcriteria.NewRow
-        drcriteria("Field") = "UserID"
+        drcriteria("Field") = "HL7Messages.UserID"
         drcriteria("SearchType") = 1
         drcriteria("Value1") = txtReviewedBy.Text
         dtcriteria.Rows.Add(drcriteria)
@@ -96,7 +96,7 @@ Public Class GlobalSearch
             drcriteria = dtcriteria.NewRow
             drcriteria("Field") = "SearchTermID"
             drcriteria("SearchType") = 4
-            drcriteria("Value1") = ":" & Me.txtHistologySiteText.Text & ":"
+            drcriteria("Value1") = ":" & Me.txtHistologySiteText.Text & Chr(3)
             dtcriteria.Rows.Add(drcriteria)
         End If
         If Me.txtHistology.Text <> "" Then
