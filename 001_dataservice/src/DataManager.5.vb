@@ -513,7 +513,6 @@ Partial Public Class DataManager
         sr = New StreamReader(fullpath)
         Message = sr.ReadToEnd
         sr.Close()
-        Message = Replace(Message, "'", "''")
         cmd.Connection = m_conPhinms
         cmd.CommandText = "select recordid, localfilename, service, payloadtextcontent from " & queue
         da.SelectCommand = cmd

@@ -231,8 +231,8 @@ Public Class PHINMSQueueStatus
             Dim readToEndStream As New StreamReader(strFilepath)
             strContent = readToEndStream.ReadToEnd()
             readToEndStream.Close()
-            ' The source path is passed along with the content.
-            DataService.WriteContentToPHINMSQueue(configoption.GetOption("queuename"), strContent, strFilepath)
+            ' The queue's service code is written with the file's content.
+            DataService.WriteContentToPHINMSQueue(configoption.GetOption("queuename"), configoption.GetOption("servicecode"), strFilepath)
         End If
 
     End Sub
