@@ -216,6 +216,7 @@ Public Class Demo
         Dim x As Integer
         Dim datafieldname As String
         Dim itemvalue As String
+        Dim color As String
 
         If Write = True Then
             test.StartParagraph(para)
@@ -229,6 +230,7 @@ Public Class Demo
 
                 datafieldname = maptable.Rows(x).Item("DataFieldName")
                 itemvalue = ""
+                color = ""
 
                 ' A failed lookup sets Err and leaves itemvalue as "", which the required-item
                 ' check below then reports.
@@ -245,6 +247,8 @@ Public Class Demo
                 'check for missing required items
                 If (Err.Number > 0 Or itemvalue = "") And (maptable.Rows(x).Item("NAACCROptionality") = "R" Or maptable.Rows(x).Item("NAACCROptionality") = "R*") Then
 
+                    ' The item is marked in red in the report as well as logged.
+                    color = "Red"
                     If itemvalue = "" Then
                         Logger.Write("Missing required data item " & maptable.Rows(x).Item("HL7Element"))
                     Else
@@ -265,8 +269,8 @@ Public Class Demo
 
                 If Write = True Then
 
-                    test.AddText(maptable.Rows(x).Item("HL7Element") & "-" & maptable.Rows(x).Item("HL7ElementName") & " -- " & maptable.Rows(x).Item("NAACCRItemName") & ": ", "Georgia", False, False, False, "")
-                    test.AddText(itemvalue, "Georgia", False, False, False, "")
+                    test.AddText(maptable.Rows(x).Item("HL7Element") & "-" & maptable.Rows(x).Item("HL7ElementName") & " -- " & maptable.Rows(x).Item("NAACCRItemName") & ": ", "Georgia", False, False, False, color)
+                    test.AddText(itemvalue, "Georgia", False, False, False, color)
                     test.AddLine()
 
                 End If
