@@ -745,6 +745,7 @@ L3:
                     frm.Refresh()
 
                     TotalCancerTerms = 0
+                    TotalNonreportableTerms = 0
                     PathFinalDx = ""
                     PathTextDx = ""
                     PathClinicalHx = ""
@@ -823,30 +824,41 @@ L3:
                             g_oNegEx.Reset()
                             g_oNegEx.SearchText = PipedMessage
                             g_oNegEx.ParseTermsEx(1, 1)
+                            ' As in WriteToDB, each blanked section gets its original text back in
+                            ' parsedstrings, so the stored sections keep it without markup.
+                            Dim parsedstrings() As String = Split(g_oNegEx.IndexedSearchString, vbVerticalTab)
                             If Not ReportableTextSection("PathFinalDiagnosis") Then
                                 PathFinalDx = SaveFinaldx
+                                parsedstrings(0) = PathFinalDx
                             End If
                             If Not ReportableTextSection("PathTextDiagnosis") Then
                                 PathTextDx = SaveTextDx
+                                parsedstrings(1) = PathTextDx
                             End If
 
                             If Not ReportableTextSection("PathNatureOfSpecimen") Then
                                 PathNatureOfSpec = SaveNatureOfSpec
+                                parsedstrings(3) = PathNatureOfSpec
                             End If
                             If Not ReportableTextSection("PathGrossPathology") Then
                                 Grosspathology = SaveGrosspathology
+                                parsedstrings(4) = Grosspathology
                             End If
                             If Not ReportableTextSection("PathMicroPathology") Then
                                 Micropathology = SaveMicropathology
+                                parsedstrings(5) = Micropathology
                             End If
                             If Not ReportableTextSection("PathCommentSection") Then
                                 CommentSection = SaveCommentsSection
+                                parsedstrings(6) = CommentSection
                             End If
                             If Not ReportableTextSection("PathSupplReports") Then
                                 SupplReports = SaveSupplReports
+                                parsedstrings(7) = SupplReports
                             End If
                             If Not ReportableTextSection("PathClinicalHistory") Then
                                 PathClinicalHx = SaveClinicalHx
+                                parsedstrings(2) = PathClinicalHx
                             End If
 
 
@@ -864,7 +876,7 @@ L3:
                             ReDim Preserve g_sNegatedFilterTerms(1)
 
                             g_sParsedTextWithIDs(0) = g_oNegEx.SearchStringWithTermIDs
-                            g_sParsedTextWithoutIDs(0) = g_oNegEx.IndexedSearchString
+                            g_sParsedTextWithoutIDs(0) = Join(parsedstrings, vbVerticalTab)
                             g_sNegatedFilterTerms(0) = g_oNegEx.GetNegatedTerms()
 
                             ' The raw line is stored with report type 2 only after the term search
@@ -874,7 +886,7 @@ L3:
 
                             If m_SearchTerms = "Discard" And TotalNonreportableTerms = TotalCancerTerms Then
                                 DataService.DeleteHL7Message(MSGID)
-                                Exit Sub
+                                Continue For
                             End If
 
                             If m_SearchTerms = "Mark" Then
@@ -1021,22 +1033,22 @@ L3:
                                     Select Case l
                                         Case 53
                                             'text diagnosis
-                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(0), g_sNegatedFilterTerms(0), "HTML")
+                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(1), g_sNegatedFilterTerms(0), "HTML")
                                         Case 54
                                             'clinical history
-                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(1), g_sNegatedFilterTerms(0), "HTML")
+                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(2), g_sNegatedFilterTerms(0), "HTML")
                                         Case 55
                                             'nature of specimen
-                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(2), g_sNegatedFilterTerms(0), "HTML")
+                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(3), g_sNegatedFilterTerms(0), "HTML")
                                         Case 56
                                             'gross pathology
-                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(3), g_sNegatedFilterTerms(0), "HTML")
+                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(4), g_sNegatedFilterTerms(0), "HTML")
                                         Case 57
                                             'micropathology
-                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(4), g_sNegatedFilterTerms(0), "HTML")
+                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(5), g_sNegatedFilterTerms(0), "HTML")
                                         Case 58
                                             'final diagnosis
-                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(5), g_sNegatedFilterTerms(0), "HTML")
+                                            dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(0), g_sNegatedFilterTerms(0), "HTML")
                                         Case 59
                                             'comment section
                                             dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(6), g_sNegatedFilterTerms(0), "HTML")

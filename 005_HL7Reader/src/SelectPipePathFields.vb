@@ -51,6 +51,8 @@ Public Class SelectPipePathFields
         Next
         dtSelectedFields.AcceptChanges()
         DataService.SavePathPipeFields(dtSelectedFields)
+        ' The Workbench shows the fields in datamap_pipe, which Initialize loaded.
+        datamap_pipe = DataService.GetUserSelectedPipePathFields
         Dispose()
     End Sub
 

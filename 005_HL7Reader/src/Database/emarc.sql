@@ -29,7 +29,7 @@ CREATE TABLE pv1 (msgid INTEGER);
 CREATE TABLE orc (pathid INTEGER, msgid INTEGER, pathordfacilityname TEXT COLLATE NOCASE, pathordfacilitynumber TEXT COLLATE NOCASE);
 CREATE TABLE obr (pathid INTEGER, msgid INTEGER, pathreportnumber TEXT COLLATE NOCASE, pathdatespeccollection TEXT COLLATE NOCASE, specimenreceiveddatetime TEXT COLLATE NOCASE, resultschngdatetime TEXT COLLATE NOCASE, univserviceidentifier TEXT COLLATE NOCASE, pathordclientphyslicnum TEXT COLLATE NOCASE, pathordclientphyslastname TEXT COLLATE NOCASE, primarysurgeon TEXT COLLATE NOCASE, pathologistlicensenumber TEXT COLLATE NOCASE, pathologistlastname TEXT COLLATE NOCASE, pathologistfirstname TEXT COLLATE NOCASE, pathologistmiddlename TEXT COLLATE NOCASE);
 CREATE TABLE obx (obxid INTEGER, pathid INTEGER, msgid INTEGER, spmid INTEGER, valuetype TEXT COLLATE NOCASE, observationidentifier TEXT COLLATE NOCASE, observationidentifiertext TEXT COLLATE NOCASE, observationvaluecode TEXT COLLATE NOCASE, observationvaluetext TEXT COLLATE NOCASE);
-CREATE TABLE parsedpipedpathreport (msgid INTEGER, pathreportnumber TEXT COLLATE NOCASE, pathdatespeccollection TEXT COLLATE NOCASE, namelast TEXT COLLATE NOCASE, namefirst TEXT COLLATE NOCASE, sex TEXT COLLATE NOCASE, pathtextdiagnosis TEXT COLLATE NOCASE, pathclinicalhistory TEXT COLLATE NOCASE, pathnatureofspecimen TEXT COLLATE NOCASE, pathgrosspathology TEXT COLLATE NOCASE, pathmicropathology TEXT COLLATE NOCASE, pathfinaldiagnosis TEXT COLLATE NOCASE, pathcommentsection TEXT COLLATE NOCASE, pathsupplreports TEXT COLLATE NOCASE, textstaging TEXT COLLATE NOCASE, filterindexedtext TEXT COLLATE NOCASE, siteindexedtext TEXT COLLATE NOCASE, histologyindexedtext TEXT COLLATE NOCASE, negatedfilters TEXT COLLATE NOCASE, negatedsites TEXT COLLATE NOCASE, negatedhistologies TEXT COLLATE NOCASE);
+CREATE TABLE parsedpipedpathreport (msgid INTEGER, pathreportingfacid TEXT COLLATE NOCASE, pathreportnumber TEXT COLLATE NOCASE, pathdatespeccollection TEXT COLLATE NOCASE, namelast TEXT COLLATE NOCASE, namefirst TEXT COLLATE NOCASE, sex TEXT COLLATE NOCASE, pathtextdiagnosis TEXT COLLATE NOCASE, pathclinicalhistory TEXT COLLATE NOCASE, pathnatureofspecimen TEXT COLLATE NOCASE, pathgrosspathology TEXT COLLATE NOCASE, pathmicropathology TEXT COLLATE NOCASE, pathfinaldiagnosis TEXT COLLATE NOCASE, pathcommentsection TEXT COLLATE NOCASE, pathsupplreports TEXT COLLATE NOCASE, textstaging TEXT COLLATE NOCASE, filterindexedtext TEXT COLLATE NOCASE, siteindexedtext TEXT COLLATE NOCASE, histologyindexedtext TEXT COLLATE NOCASE, negatedfilters TEXT COLLATE NOCASE, negatedsites TEXT COLLATE NOCASE, negatedhistologies TEXT COLLATE NOCASE);
 
 -- Report texts and abstracts
 CREATE TABLE obxcombinedtexts (pathid INTEGER, msgid INTEGER, spmid INTEGER, pathfinaldiagnosis TEXT COLLATE NOCASE, pathtextdiagnosis TEXT COLLATE NOCASE, pathclinicalhistory TEXT COLLATE NOCASE, pathnatureofspecimen TEXT COLLATE NOCASE, pathgrosspathology TEXT COLLATE NOCASE, pathmicropathology TEXT COLLATE NOCASE, pathcommentsection TEXT COLLATE NOCASE, pathsupplreports TEXT COLLATE NOCASE, pathfinaldiagnosis_html TEXT COLLATE NOCASE, pathtextdiagnosis_html TEXT COLLATE NOCASE, pathclinicalhistory_html TEXT COLLATE NOCASE, pathnatureofspecimen_html TEXT COLLATE NOCASE, pathgrosspathology_html TEXT COLLATE NOCASE, pathmicropathology_html TEXT COLLATE NOCASE, pathcommentsection_html TEXT COLLATE NOCASE, pathsupplreports_html TEXT COLLATE NOCASE, filterindexedtext TEXT COLLATE NOCASE, negatedfilters TEXT COLLATE NOCASE, searchtermid TEXT COLLATE NOCASE, siteindexedtext TEXT COLLATE NOCASE, histologyindexedtext TEXT COLLATE NOCASE, negatedsites TEXT COLLATE NOCASE, negatedhistologies TEXT COLLATE NOCASE);
@@ -147,3 +147,22 @@ INSERT INTO siteconfirmation (confirmingterm) VALUES ('primary');
 INSERT INTO general_histo_pairs (histo_pairs_low, histo_pairs_high, histo_pairs_preferred) VALUES (8010, 8140, 8140), (8010, 8500, 8500), (8140, 8500, 8500), (8000, 8010, 8010), (8000, 8140, 8140);
 INSERT INTO bb_histo_pairs (histo_pairs_low, histo_pairs_high, histo_pairs_preferred) VALUES (94003, 94403, 94403);
 INSERT INTO sitepairs (site_pair_low, site_pair_high, site_pair_preferred) VALUES ('C189', 'C509', 'C509');
+
+-- Import of pipe-delimited pathology reports: delimited map (field positions, dates, lengths) and the fields the Workbench shows
+INSERT INTO pipedelimitedmap (naaccr_item_no, naaccritemname, sequence, datafieldname, datatype, fieldlength, conversion) VALUES
+ (7010, 'Path--Reporting Fac ID', 3, 'pathreportingfacid', 'A', 15, NULL),
+ (2230, 'Name--Last', 5, 'namelast', 'A', 40, NULL),
+ (2240, 'Name--First', 6, 'namefirst', 'A', 40, NULL),
+ (220, 'Sex', 9, 'sex', 'A', 1, NULL),
+ (7090, 'Path Report Number', 23, 'pathreportnumber', 'A', 20, NULL),
+ (7320, 'Path Date Spec Collection', 24, 'pathdatespeccollection', 'D', 8, NULL),
+ (NULL, 'Text Diagnosis', 54, 'PATHTEXTDIAGNOSIS', 'T', NULL, NULL),
+ (NULL, 'Clinical History', 55, 'PATHCLINICALHISTORY', 'T', NULL, NULL),
+ (NULL, 'Nature of Specimen', 56, 'PATHNATUREOFSPECIMEN', 'T', NULL, NULL),
+ (NULL, 'Gross Pathology', 57, 'PATHGROSSPATHOLOGY', 'T', NULL, NULL),
+ (NULL, 'Micro Pathology', 58, 'PATHMICROPATHOLOGY', 'T', NULL, NULL),
+ (NULL, 'Final Diagnosis', 59, 'PATHFINALDIAGNOSIS', 'T', NULL, NULL),
+ (NULL, 'Comment Section', 60, 'PATHCOMMENTSECTION', 'T', NULL, NULL),
+ (NULL, 'Supplemental Reports', 61, 'PATHSUPPLREPORTS', 'T', NULL, NULL),
+ (NULL, 'Text--Staging', 62, 'TEXTSTAGING', 'T', NULL, NULL);
+INSERT INTO pipepathdisplay (pipesequence, displaysequence) VALUES (23, 1), (5, 2), (6, 3), (24, 4), (59, 5);
