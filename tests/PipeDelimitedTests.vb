@@ -50,12 +50,10 @@ Public Class PipeDelimitedTests
 
         test.TestFile(Sample)
 
-        Assert.Equal(3, test.lstResults.Items.Count)
-        Assert.Equal("OK", test.lstResults.Items(0).SubItems(1).Text)
-        Assert.Equal("OK", test.lstResults.Items(1).SubItems(1).Text)
-        Assert.Equal("3", test.lstResults.Items(2).Text)
-        Assert.Equal("Expected at least 62 pipes, found 39. Field value was larger than expected: Field: sex, Expected: 1, Got: 6. " &
-                     "Misformatted date: 2026031 found in pathdatespeccollection.", test.lstResults.Items(2).SubItems(1).Text)
+        Dim rows As String = String.Join(vbLf, test.lstResults.Items.Cast(Of Windows.Forms.ListViewItem).Select(Function(r) r.Text & ": " & r.SubItems(1).Text))
+        Assert.Equal("1: OK" & vbLf & "2: OK" & vbLf & "3: Expected at least 62 pipes, found 39" & vbLf &
+                     "3: Field value was larger than expected: Field: sex, Expected: 1, Got: 6" & vbLf &
+                     "3: Misformatted date: 2026031 found in pathdatespeccollection", rows)
         Assert.Equal("0", Value("select count(*) from hl7messages"))
     End Sub
 

@@ -21,12 +21,12 @@ Public Class ImportPipedFile
                 If frmBatches IsNot Nothing Then
                     frmBatches.Invalidate()
                 End If
-                Dispose()
+                Close()
             End If
         End If
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Dispose()
+        Close()
     End Sub
 End Class

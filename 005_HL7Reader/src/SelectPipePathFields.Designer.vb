@@ -125,6 +125,7 @@ Partial Class SelectPipePathFields
         'btnSave
         '
         Me.btnSave.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.btnSave.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnSave.Location = New System.Drawing.Point(631, 462)
         Me.btnSave.Name = "btnSave"
         Me.btnSave.Size = New System.Drawing.Size(62, 25)

@@ -120,7 +120,10 @@ Public Class SelectPipePathFields
 
 
     Private Sub btnUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUp.Click
-        For Each i As Integer In lstSelectedFields.SelectedIndices
+        ' As in btnDown_Click, the indices are copied first: under Mono, enumerating
+        ' SelectedIndices while items move throws.
+        Dim selectedIndexes As New ArrayList(lstSelectedFields.SelectedIndices)
+        For Each i As Integer In selectedIndexes
             'All above zero
             If i > 0 Then
                 Dim selectedItem As Object = lstSelectedFields.Items(i)

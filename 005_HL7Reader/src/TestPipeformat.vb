@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Checks a pipe-delimited file against pipedelimitedmap as ImportPipeFormattedPathReports reads
-''' it, without storing anything, and lists each record with its faults or "OK".
+''' it, without storing anything, and lists each record as "OK" or with one row per fault.
 ''' </summary>
 Public Class TestPipeformat
 
@@ -23,7 +23,7 @@ Public Class TestPipeformat
         Dim dtpipedmap As DataTable = DataService.getpipemap
         Dim objMessages() As String = Split(IO.File.ReadAllText(File), vbCrLf)
         Dim PathMessage() As String
-        Dim faults As String
+        Dim faults As List(Of String)
         Dim l As Integer, lastSequence As Integer
         Dim item As ListViewItem
 
@@ -35,25 +35,28 @@ Public Class TestPipeformat
         For i As Integer = 0 To UBound(objMessages) - 1
             PathMessage = Split(objMessages(i), "|")
             If UBound(PathMessage) > 0 Then
-                faults = ""
+                faults = New List(Of String)
                 If UBound(PathMessage) < lastSequence Then
-                    faults = faults & "Expected at least " & lastSequence & " pipes, found " & UBound(PathMessage) & ". "
+                    faults.Add("Expected at least " & lastSequence & " pipes, found " & UBound(PathMessage))
                 End If
                 For Each drv As DataRow In dtpipedmap.Rows
                     l = drv("Sequence") - 1
                     If l < UBound(PathMessage) Then
                         If drv("datatype") = "D" And Len(Trim(PathMessage(l))) <> 8 Then
-                            faults = faults & "Misformatted date: " & PathMessage(l) & " found in " & drv("datafieldname") & ". "
+                            faults.Add("Misformatted date: " & PathMessage(l) & " found in " & drv("datafieldname"))
                         ElseIf (l < 53 Or l > 61) And Not IsDBNull(drv("fieldlength")) Then
                             If Len(PathMessage(l)) > drv("fieldlength") Then
-                                faults = faults & "Field value was larger than expected: Field: " & drv("datafieldname") & ", Expected: " & drv("fieldlength") & ", Got: " & Len(PathMessage(l)) & ". "
+                                faults.Add("Field value was larger than expected: Field: " & drv("datafieldname") & ", Expected: " & drv("fieldlength") & ", Got: " & Len(PathMessage(l)))
                             End If
                         End If
                     End If
                 Next
-                item = New ListViewItem(CStr(i + 1))
-                item.SubItems.Add(If(faults = "", "OK", Trim(faults)))
-                lstResults.Items.Add(item)
+                If faults.Count = 0 Then faults.Add("OK")
+                For Each fault As String In faults
+                    item = New ListViewItem(CStr(i + 1))
+                    item.SubItems.Add(fault)
+                    lstResults.Items.Add(item)
+                Next
             End If
         Next
     End Sub
