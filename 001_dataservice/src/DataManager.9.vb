@@ -126,16 +126,16 @@ Partial Public Class DataManager
             cmd.CommandText = "delete from MSH where msgid in (select msgid from hl7messages where reportabilitystatus = " & ReportabilityStatus.Nonreportable & " or reportabilitystatus = " & ReportabilityStatus.ManualNonreportable & ")"
             cmd.ExecuteNonQuery()
 
-            cmd.CommandText = "delete from OBR where msgid in (select msgid from hl7messages where reportabilitystatus = " & ReportabilityStatus.Nonreportable & " or reportabilitystatus = " & ReportabilityStatus.ManualNonreportable & ")"
+            ' OBX rows are found through their OBR rows, so they go before OBR. Jet needs DELETE
+            ' table.* with a join, while SQL Server needs DELETE FROM table FROM join.
+            If m_con.ConnectionString.IndexOf("Jet") > 0 Then
+                cmd.CommandText = "delete obx.* from OBX inner join obr on obx.pathid = obr.pathid where obr.msgid in (select msgid from hl7messages where reportabilitystatus =" & ReportabilityStatus.Nonreportable & " or reportabilitystatus =" & ReportabilityStatus.ManualNonreportable & ")"
+            Else 'sql server
+                cmd.CommandText = "delete from obx from OBR inner join obx on obx.pathid = obr.pathid where obr.msgid in (select msgid from hl7messages where reportabilitystatus =" & ReportabilityStatus.Nonreportable & " or reportabilitystatus =" & ReportabilityStatus.ManualNonreportable & ")"
+            End If
             cmd.ExecuteNonQuery()
 
-            ' Jet needs DELETE table.* with a join, while SQL Server needs DELETE FROM table FROM
-            ' join.
-            If m_con.ConnectionString.IndexOf("Jet") > 0 Then
-                cmd.CommandText = "delete obx.* from OBX inner join obr on obx.pathid = obr.pathid where msgid in (select msgid from hl7messages where reportabilitystatus =" & ReportabilityStatus.Nonreportable & " or reportabilitystatus =" & ReportabilityStatus.ManualNonreportable & ")"
-            Else 'sql server
-                cmd.CommandText = "delete from obx from OBR inner join obx on obx.pathid = obr.pathid where msgid in (select msgid from hl7messages where reportabilitystatus =" & ReportabilityStatus.Nonreportable & " or reportabilitystatus =" & ReportabilityStatus.ManualNonreportable & ")"
-            End If
+            cmd.CommandText = "delete from OBR where msgid in (select msgid from hl7messages where reportabilitystatus = " & ReportabilityStatus.Nonreportable & " or reportabilitystatus = " & ReportabilityStatus.ManualNonreportable & ")"
             cmd.ExecuteNonQuery()
 
             cmd.CommandText = "delete from OBXCOMBINEDTEXTS where msgid in (select msgid from hl7messages where reportabilitystatus = " & ReportabilityStatus.Nonreportable & " or reportabilitystatus = " & ReportabilityStatus.ManualNonreportable & ")"

@@ -28,7 +28,9 @@ Public Class AssignBatch
             ' logged.
             DataService.LogUserAction(0, 0, BatchID, 14, g_UserID, "Assigned batch: " & BatchID & " to " & lstUsers.SelectedItem.value)
             MsgBox("Batch : " & BatchID & " is assigned to " & lstUsers.SelectedItem.value)
-            Me.Dispose()
+            ' Close, as Mono leaves the owner disabled when a modal form is disposed after a
+            ' message box.
+            Me.Close()
         Else
             MsgBox("Please select a user to assign the batch to.", MsgBoxStyle.OkOnly, "eMaRC Plus")
         End If

@@ -5,11 +5,11 @@ Public Class Audit
         Dim row As DataRow, lItem As ListItem
 
         ' Default range is the last seven days through today: opened on the 10th, it shows the 3rd
-        ' to the 10th.
-        dtFrom.Text = Today.AddDays(-7)
+        ' to the 10th. The format is set first, as Mono reads the text in the picker's format.
         dtFrom.Format = DateTimePickerFormat.Short
-        dtTo.Text = Today
+        dtFrom.Text = Today.AddDays(-7)
         dtTo.Format = DateTimePickerFormat.Short
+        dtTo.Text = Today
 
         dt2 = DataService.getusers
         lstUsers.Items.Clear()

@@ -15,6 +15,8 @@ Public Class ManageErrorHandling
         ' Every combo box needs a selection here, and Load sets one only when the stored code is
         ' in that list. The display flag is saved as 1 or 0.
         DataService.writeexceptionhandler(cmbInvalidStructures.SelectedItem.value, cmbMissingRequiredItems.SelectedItem.value, cmbInvalidItemLengths.SelectedItem.value, cmbInvalidItems.SelectedItem.value, IIf(chkDisplayMessage.Checked = True, 1, 0))
+        ' The import reads the settings loaded at start, so they are loaded again for the next one.
+        g_ExceptionHandler = DataService.ReadExceptionHandler
         Me.Close()
     End Sub
 
