@@ -21,7 +21,7 @@ Public Class SelectAbstractFields
                     If Not DataService.IsUserSelectedField(drElement.Item("NAACCR_Item_no")) Then
                         Dim oListItem As New ListItem()
                         oListItem.Index = i
-                        oListItem.Value = drElement.Item("naaccr_item_no")
+                        oListItem.Value = CStr(drElement.Item("naaccr_item_no"))
                         If Not IsDBNull(drElement.Item("hl7element")) Then
                             oListItem.Text = drElement.Item("description") & " (" & drElement.Item("Naaccr_item_no") & ") - " & drElement.Item("HL7Element")
                         Else
@@ -58,7 +58,7 @@ Public Class SelectAbstractFields
             Dim strHL7Element As String = DataService.GetHL7ElementByNAACCRNumber(drElement.Item("NAACCR_Item_no"))
             Dim nmi As New ListItem()
             nmi.Index = i
-            nmi.Value = drElement("naaccr_item_no")
+            nmi.Value = CStr(drElement("naaccr_item_no"))
             If strHL7Element <> "" Then
                 ' The four leading spaces indent fields under their header. btnRemove strips them
                 ' again with LTrim.
@@ -106,6 +106,8 @@ Public Class SelectAbstractFields
         Next
         dtSelectedFields.AcceptChanges()
         DataService.SaveAbstractFields(dtSelectedFields)
+        ' Closed first: under Mono a modal form that is only disposed leaves its owner disabled.
+        Me.Close()
         Me.Dispose()
     End Sub
 
@@ -303,6 +305,7 @@ Public Class SelectAbstractFields
     End Function
 
     Private Sub btnCancel_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+        Me.Close()
         Me.Dispose()
     End Sub
 End Class

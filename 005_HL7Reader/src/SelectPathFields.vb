@@ -139,10 +139,13 @@ Public Class SelectPathFields
         '7/29/08
         LoadDataSegmentsViews()
         RefreshVisibleFields()
+        ' Closed first: under Mono a modal form that is only disposed leaves its owner disabled.
+        Me.Close()
         Me.Dispose()
     End Sub
 
     Private Sub btnCancel_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+        Me.Close()
         Me.Dispose()
     End Sub
 End Class
