@@ -260,7 +260,7 @@ Partial Public Class DataManager
 
         ' The length column is recomputed from the new term because the Get methods sort by it.
         ' Len treats Nothing as 0, and "carcinoma" gives 9.
-        command.CommandText = "update searchterms_combined set searchterm = ?, length = " & Len(ToTerm).ToString & " where emarcid = " & ID.ToString
+        command.CommandText = "update search_terms_combined set searchterm = ?, length = " & Len(ToTerm).ToString & " where emarcid = " & ID.ToString
         ' Nothing becomes an empty string so the parameter is always sent with a value.
         command.Parameters.AddWithValue("?", If(ToTerm, ""))
 

@@ -19,9 +19,9 @@ Public Class ManageFilterTerms
         dv = New DataView(DataService.GetSearchTerms)
         dv.Sort = "SearchTerm"
         dgTerms.DataSource = dv
-        ' Column 0 holds the key that update and delete read, so it stays bound and only its width
-        ' is reduced.
-        dgTerms.Columns(0).Width = 0
+        ' Column 0 holds the key that update and delete read, so it stays bound and is only hidden
+        ' (a width of 0 is below the column's minimum and throws).
+        dgTerms.Columns(0).Visible = False
         dgTerms.Columns(1).Width = 500
     End Sub
 
@@ -79,7 +79,7 @@ Public Class ManageFilterTerms
                     ' Needs a selected row; with none, SelectedRows(0) throws.
                     DataService.Updatesearchterm(dgTerms.SelectedRows(0).Cells(0).Value, txtSearch.Text)
                 Else
-                    DataService.Updatesearchterm(dgTerms.SelectedRows(0).Cells(0).Value, txtSearch.Text, txtHistology.Text, txtSite.Text, txtBehavior.Text, CStr(dgTerms.SelectedRows(0).Cells(0).Value).Substring(0, 1))
+                    DataService.Updatesearchterm(dgTerms.SelectedRows(0).Cells(0).Value, txtSearch.Text, txtHistology.Text, txtSite.Text, txtBehavior.Text, CStr(dgTerms.SelectedRows(0).Cells(5).Value).Substring(0, 1))
                 End If
                 Me.LoadSearchGrid()
             End If
@@ -124,7 +124,7 @@ Public Class ManageFilterTerms
         dv.Sort = "SearchTerm"
         Me.dgTerms.DataBindings.Clear()
         Me.dgTerms.DataSource = dv
-        dgTerms.Columns(0).Width = 0
+        dgTerms.Columns(0).Visible = False
         dgTerms.Columns(1).Width = 500
 
     End Sub

@@ -50,9 +50,8 @@ Public Class SearchTermsTable
         If globals.DataService.isauthorized(globals.g_UserID, globals.Functions.UpdateSearchTerms) Then
             If txtSearch.Text <> "" Then
                 If MsgBox("Delete " & txtSearch.Text & "?", MsgBoxStyle.YesNo, "eMaRC Plus") = MsgBoxResult.Yes Then
-                    ' The term is deleted by its text in the box, not by the selected row's
-                    ' number.
-                    globals.DataService.deletesearchterm(txtSearch.Text)
+                    ' The selected row's term is deleted: the grid lists search_terms_combined, type 1.
+                    globals.DataService.deletesearchterm(m_termid, 1)
                     ' A new view drops any Find filter, and the sort must be set again.
                     dv = New DataView(globals.DataService.GetfilterTerms)
                     dv.Sort = "SearchTerm"
@@ -77,7 +76,7 @@ Public Class SearchTermsTable
                 sPreviousTerm = dgTerms.SelectedRows(0).Cells(1).Value
                 sUpdatedTerm = txtSearch.Text
                 If MsgBox("Change " & sPreviousTerm & vbCrLf & "to" & vbCrLf & sUpdatedTerm, MsgBoxStyle.YesNo, "eMaRC Plus") = MsgBoxResult.Yes Then
-                    globals.DataService.updatesearchterm(UCase(sPreviousTerm), UCase(sUpdatedTerm), UCase(sUpdatedUser), UCase(sUpdatedDate))
+                    globals.DataService.updatesearchterm(m_termid, UCase(sUpdatedTerm))
                     dv = New DataView(globals.DataService.GetfilterTerms)
                     dv.Sort = "SearchTerm"
                     dgTerms.DataSource = dv
@@ -96,7 +95,7 @@ Public Class SearchTermsTable
             sdatebegin = ""
             sdateend = ""
             If txtSearch.Text = "" = False Then
-                globals.DataService.addsearchterm(UCase(txtSearch.Text), UCase(sdateend), UCase(sdatebegin))
+                globals.DataService.addsearchterm(UCase(txtSearch.Text), UCase(sdateend), UCase(sdatebegin), "", 1)
                 dv = New DataView(globals.DataService.GetfilterTerms)
                 dv.Sort = "SearchTerm"
                 dgTerms.DataSource = dv
