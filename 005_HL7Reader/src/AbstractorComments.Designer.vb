@@ -22,16 +22,26 @@ Partial Class AbstractorComments
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.txtComment = New System.Windows.Forms.TextBox()
+        Me.btnOK = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
         'txtComment
         '
         Me.txtComment.Location = New System.Drawing.Point(12, 12)
         Me.txtComment.Name = "txtComment"
-        Me.txtComment.Size = New System.Drawing.Size(376, 226)
+        Me.txtComment.Size = New System.Drawing.Size(376, 196)
         Me.txtComment.TabIndex = 0
         Me.txtComment.Multiline = True
-        Me.txtComment.ReadOnly = True
+        Me.txtComment.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        '
+        'btnOK
+        '
+        Me.btnOK.Location = New System.Drawing.Point(313, 215)
+        Me.btnOK.Name = "btnOK"
+        Me.btnOK.Size = New System.Drawing.Size(75, 23)
+        Me.btnOK.TabIndex = 1
+        Me.btnOK.Text = "OK"
+        Me.btnOK.UseVisualStyleBackColor = True
         '
         'AbstractorComments
         '
@@ -39,6 +49,7 @@ Partial Class AbstractorComments
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(400, 250)
         Me.Controls.Add(Me.txtComment)
+        Me.Controls.Add(Me.btnOK)
         Me.Name = "AbstractorComments"
         Me.Text = "Abstractor Comments"
         Me.ResumeLayout(False)
@@ -46,4 +57,5 @@ Partial Class AbstractorComments
 
     End Sub
     Friend WithEvents txtComment As System.Windows.Forms.TextBox
+    Friend WithEvents btnOK As System.Windows.Forms.Button
 End Class

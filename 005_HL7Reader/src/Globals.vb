@@ -464,7 +464,8 @@ Module globals
             If rowFields("Prompting") = "F" Then
                 If rowFields("naaccr_item_no") = 400 Then
                     Dim button As New Button
-                    Dim bitmap1 As New Bitmap(Application.StartupPath & "\Images\search.gif")
+                    ' GDI+ opens the image file itself, so the path takes the system's separator.
+                    Dim bitmap1 As New Bitmap(IO.Path.Combine(Application.StartupPath, "Images", "search.gif"))
                     button.Image = bitmap1
                     button.Width = 20
                     button.Name = "btn" & rowFields("naaccr_item_no")
@@ -480,7 +481,7 @@ Module globals
                 'add event handlers for histology look up form
                 If rowFields("naaccr_item_no") = 522 Then
                     Dim button As New Button
-                    Dim bitmap1 As New Bitmap(Application.StartupPath & "\Images\search.gif")
+                    Dim bitmap1 As New Bitmap(IO.Path.Combine(Application.StartupPath, "Images", "search.gif"))
                     button.Image = bitmap1
                     button.Width = 20
                     button.Name = "btn" & rowFields("naaccr_item_no")
@@ -828,6 +829,13 @@ Module globals
                     If Not control Is Nothing Then control.Text = msgrow.Item(rowobxmap("obxtext"))
                 End If
             Next
+
+            ' The hidden report number and lab ID that SaveAbstracts writes, taken from the
+            ' selected message row as LoadAbstract takes them.
+            panel1.Controls.Find("pathreportnumber", False)(0).Text = frmWorkbench.lstMessages.SelectedItems(0).SubItems(2).Text
+            Dim labid As String = frmWorkbench.lstMessages.SelectedItems(0).SubItems(7).Text
+            If UBound(Split(labid, "^")) >= 2 Then labid = Split(labid, "^")(1)
+            panel1.Controls.Find("pathlabid", False)(0).Text = labid
         End If
 
     End Sub

@@ -60,6 +60,7 @@ Partial Class MissingCritical
         Me.Controls.Add(Me.lstCritical)
         Me.Controls.Add(Me.btnOK)
         Me.Name = "MissingCritical"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "Missing Critical Fields"
         Me.ResumeLayout(False)
         Me.PerformLayout()

@@ -147,3 +147,20 @@ INSERT INTO siteconfirmation (confirmingterm) VALUES ('primary');
 INSERT INTO general_histo_pairs (histo_pairs_low, histo_pairs_high, histo_pairs_preferred) VALUES (8010, 8140, 8140), (8010, 8500, 8500), (8140, 8500, 8500), (8000, 8010, 8010), (8000, 8140, 8140);
 INSERT INTO bb_histo_pairs (histo_pairs_low, histo_pairs_high, histo_pairs_preferred) VALUES (94003, 94403, 94403);
 INSERT INTO sitepairs (site_pair_low, site_pair_high, site_pair_preferred) VALUES ('C189', 'C509', 'C509');
+
+-- Abstracting and export of abstracts: the abstract's fields and sections, the primary site and histology lookups
+INSERT INTO abstractsections (sectionname) VALUES ('Patient'), ('Tumor'), ('Pathology report');
+INSERT INTO abstractfields (naaccr_item_no, sequence, section, defaultvalue, critical, backcolor, forecolor, prompt) VALUES
+ (2230, 1, 'Patient', '', 1, '', '', ''),
+ (2240, 2, 'Patient', '', 0, '', '', ''),
+ (240, 3, 'Patient', '', 1, '', '', ''),
+ (220, 4, 'Patient', '', 1, '', '', ''),
+ (400, 5, 'Tumor', '', 1, '', '', ''),
+ (522, 6, 'Tumor', '', 1, '', '', ''),
+ (523, 7, 'Tumor', '', 1, '', '', ''),
+ (410, 8, 'Tumor', '', 0, '', '', ''),
+ (440, 9, 'Tumor', '', 0, '', '', ''),
+ (7090, 10, 'Pathology report', '', 1, '', '', ''),
+ (7320, 11, 'Pathology report', '', 0, '', '', '');
+INSERT INTO rpsites (value, label) VALUES ('C180', 'Cecum'), ('C187', 'Sigmoid colon'), ('C189', 'Colon, NOS'), ('C341', 'Upper lobe, lung'), ('C349', 'Lung, NOS'), ('C440', 'Skin of lip, NOS'), ('C449', 'Skin, NOS'), ('C504', 'Upper-outer quadrant of breast'), ('C509', 'Breast, NOS'), ('C619', 'Prostate gland'), ('C719', 'Brain, NOS');
+INSERT INTO histology3 (value, label) VALUES ('8000', 'Neoplasm, malignant'), ('8010', 'Carcinoma, NOS'), ('8070', 'Squamous cell carcinoma, NOS'), ('8090', 'Basal cell carcinoma, NOS'), ('8140', 'Adenocarcinoma, NOS'), ('8500', 'Infiltrating duct carcinoma, NOS'), ('8720', 'Malignant melanoma, NOS'), ('9590', 'Malignant lymphoma, NOS');
