@@ -166,3 +166,20 @@ INSERT INTO pipedelimitedmap (naaccr_item_no, naaccritemname, sequence, datafiel
  (NULL, 'Supplemental Reports', 61, 'PATHSUPPLREPORTS', 'T', NULL, NULL),
  (NULL, 'Text--Staging', 62, 'TEXTSTAGING', 'T', NULL, NULL);
 INSERT INTO pipepathdisplay (pipesequence, displaysequence) VALUES (23, 1), (5, 2), (6, 3), (24, 4), (59, 5);
+
+-- Abstracting and export of abstracts: the abstract's fields and sections, the primary site and histology lookups
+INSERT INTO abstractsections (sectionname) VALUES ('Patient'), ('Tumor'), ('Pathology report');
+INSERT INTO abstractfields (naaccr_item_no, sequence, section, defaultvalue, critical, backcolor, forecolor, prompt) VALUES
+ (2230, 1, 'Patient', '', 1, '', '', ''),
+ (2240, 2, 'Patient', '', 0, '', '', ''),
+ (240, 3, 'Patient', '', 1, '', '', ''),
+ (220, 4, 'Patient', '', 1, '', '', ''),
+ (400, 5, 'Tumor', '', 1, '', '', ''),
+ (522, 6, 'Tumor', '', 1, '', '', ''),
+ (523, 7, 'Tumor', '', 1, '', '', ''),
+ (410, 8, 'Tumor', '', 0, '', '', ''),
+ (440, 9, 'Tumor', '', 0, '', '', ''),
+ (7090, 10, 'Pathology report', '', 1, '', '', ''),
+ (7320, 11, 'Pathology report', '', 0, '', '', '');
+INSERT INTO rpsites (value, label) VALUES ('C180', 'Cecum'), ('C187', 'Sigmoid colon'), ('C189', 'Colon, NOS'), ('C341', 'Upper lobe, lung'), ('C349', 'Lung, NOS'), ('C440', 'Skin of lip, NOS'), ('C449', 'Skin, NOS'), ('C504', 'Upper-outer quadrant of breast'), ('C509', 'Breast, NOS'), ('C619', 'Prostate gland'), ('C719', 'Brain, NOS');
+INSERT INTO histology3 (value, label) VALUES ('8000', 'Neoplasm, malignant'), ('8010', 'Carcinoma, NOS'), ('8070', 'Squamous cell carcinoma, NOS'), ('8090', 'Basal cell carcinoma, NOS'), ('8140', 'Adenocarcinoma, NOS'), ('8500', 'Infiltrating duct carcinoma, NOS'), ('8720', 'Malignant melanoma, NOS'), ('9590', 'Malignant lymphoma, NOS');
