@@ -105,30 +105,32 @@ Public Class TermsAndDisplayTests
     <Fact>
     Public Sub AFieldChosenWithADefaultAndMarkedCriticalIsSavedInItsSection()
         TestDatabase.StartProgram()
-        globals.DataService.AddSection("Tumor")
+        globals.DataService.AddSection("Address")
         Dim f As New SelectAbstractFields
         f.Show()
         For Each item As ListItem In f.lstFields.Items
-            If item.Value = "440" Then f.lstFields.SelectedItem = item
+            If item.Value = "70" Then f.lstFields.SelectedItem = item
         Next
         f.btnAdd.PerformClick()
-        f.lstSelectedFields.SelectedIndex = 0
-        f.lstSections.SelectedIndex = 0
+        f.lstSelectedFields.SelectedIndex = f.lstSelectedFields.Items.Count - 1
+        For Each item As ListItem In f.lstSections.Items
+            If item.Text = "Address" Then f.lstSections.SelectedItem = item
+        Next
         f.btnAddSection.PerformClick()
 
         ' What the Properties button does, without its modal window.
         Dim fp As New FieldProperties
         fp.dtFields = GetType(SelectAbstractFields).GetField("dtSelectedFields", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
-        fp.NAACCR_Item_no = "440"
+        fp.NAACCR_Item_no = "70"
         fp.Show()
         fp.txtDefaultValue.Text = "9"
         fp.chkCritical.Checked = True
-        fp.txtPrompt.Text = "Grade at diagnosis"
+        fp.txtPrompt.Text = "City at diagnosis"
         fp.btnOK.PerformClick()
         f.btnSave.PerformClick()
 
-        Dim row As DataRow = globals.DataService.GetUserSelectedAbstractFields.Rows(0)
-        Assert.Equal("440|1|Tumor|9|1|Grade at diagnosis", String.Join("|", row("naaccr_item_no"), row("sequence"), row("section"), row("defaultvalue"), row("critical"), row("prompt")))
+        Dim row As DataRow = globals.DataService.GetUserSelectedAbstractFields.Select("naaccr_item_no = 70")(0)
+        Assert.Equal("70|12|Address|9|1|City at diagnosis", String.Join("|", row("naaccr_item_no"), row("sequence"), row("section"), row("defaultvalue"), row("critical"), row("prompt")))
     End Sub
 
     <Fact>
