@@ -20,7 +20,7 @@ Partial Class WebReport
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(WebReport))
-        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser()
+        Me.WebBrowser1 = New WebBrowser()
         Me.SuspendLayout()
         '
         'WebBrowser1
@@ -44,5 +44,5 @@ Partial Class WebReport
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents WebBrowser1 As WebBrowser
 End Class

@@ -34,7 +34,7 @@ Partial Class Workbench
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents btnPrintAbstract As System.Windows.Forms.ToolStripButton
     Friend WithEvents ToolStripSeparator9 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents WebBrowser1 As WebBrowser
     Friend WithEvents tababstracts As System.Windows.Forms.TabControl
     Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
     Friend WithEvents lblStatus As System.Windows.Forms.Label

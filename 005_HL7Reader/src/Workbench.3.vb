@@ -12,7 +12,7 @@ Partial Public Class Workbench
 
 #Region " Pathology "
 
-    Private Function GetHTMLPathReport(ByVal webbrowser1 As System.Windows.Forms.WebBrowser) As String
+    Private Function GetHTMLPathReport(ByVal webbrowser1 As WebBrowser) As String
         Dim sb As StringBuilder
         Dim firstEcc, isContinuation, showElement As Boolean
         Dim headerColor As String = "#99FF99"

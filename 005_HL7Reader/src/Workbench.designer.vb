@@ -14,7 +14,7 @@ Partial Class Workbench
         Me.btnFilter = New System.Windows.Forms.ToolStripButton
         Me.lstMessages = New System.Windows.Forms.ListView
         Me.SplitContainer2 = New System.Windows.Forms.SplitContainer
-        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser
+        Me.WebBrowser1 = New WebBrowser
         Me.pnlHeader = New System.Windows.Forms.Panel
         Me.lblStatus = New System.Windows.Forms.Label
         Me.SpecDate = New System.Windows.Forms.Label

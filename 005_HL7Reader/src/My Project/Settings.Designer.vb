@@ -18,7 +18,7 @@ Namespace My
         End Property
         <Global.System.Configuration.UserScopedSettingAttribute(), _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-         Global.System.Configuration.DefaultSettingValueAttribute("300")> _
+         Global.System.Configuration.DefaultSettingValueAttribute("702")> _
         Public Property SplitterSetting() As Integer
             Get
                 Return CType(Me("SplitterSetting"), Integer)
