@@ -145,7 +145,7 @@ Public Class HL7Message
     End Sub
 
     Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub HL7Message_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

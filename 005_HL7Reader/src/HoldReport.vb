@@ -45,12 +45,12 @@ Public Class HoldReport
         End If
 
 
-        Me.Dispose()
+        Me.Close()
 
 
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Me.Dispose()
+        Me.Close()
     End Sub
 End Class

@@ -63,11 +63,11 @@ Public Class NonReportable
         If wb.previndex < wb.lstMessages.Items.Count - 1 Then
             wb.lstMessages.Items(wb.previndex + 1).Selected() = True
         End If
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub NonReportable_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load

@@ -16,7 +16,7 @@ Public Class Reports_Filter
         Workbench = Me.Owner
         Workbench.Source = "batch"
         Workbench.LoadMessageList("NameLast")
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub Reports_Filter_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -30,6 +30,6 @@ Public Class Reports_Filter
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Me.Dispose()
+        Me.Close()
     End Sub
 End Class
