@@ -146,7 +146,7 @@ Partial Public Class DataManager
         cmd.Connection = m_con
         Dim dateFormat As String = "yyyyMMdd"
         Try
-            cmd.CommandText = "select PID.MSGID, ImportLog.ImportID, FileName, LabName, PathReportNumber, PATHDATESPECCOLLECTION, pathid, ImportDateTime, hl7messages.processingstatus as status, processingstatus, reportabilitystatus, autocodingstatus, namelast, namefirst, sex from hl7messages, importlog, PID, OBR where hl7messages.importid = importlog.importid and hl7messages.processingstatus = 2 and hl7messages.userid = ? and PID.msgid = hl7messages.msgid and obr.msgid = PID.msgid order by pid.msgid, pathreportnumber"
+            cmd.CommandText = "select PID.MSGID, ImportLog.ImportID, FileName, LabName, PathReportNumber, PATHDATESPECCOLLECTION, pathid, ImportDateTime, hl7messages.processingstatus as status, processingstatus, reportabilitystatus, autocodingstatus, siteautocoded, histologyautocoded, behaviorautocoded, namelast, namefirst, sex from hl7messages, importlog, PID, OBR where hl7messages.importid = importlog.importid and hl7messages.processingstatus = 2 and hl7messages.userid = ? and PID.msgid = hl7messages.msgid and obr.msgid = PID.msgid order by pid.msgid, pathreportnumber"
             ' OLE DB matches parameters to ? by position, not by name. A Nothing UserID is sent as
             ' an empty string.
             cmd.Parameters.AddWithValue("@UserID", If(UserID, ""))

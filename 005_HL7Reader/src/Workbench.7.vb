@@ -25,10 +25,13 @@ Partial Public Class Workbench
     ''' from the indexed texts that the import stored, into histcodes and psites.
     ''' </summary>
     Private Sub GetHistologySiteandBehaviorCodes()
+        ' As in ShowDetails, every report type but 2 (piped) is a path report, type 1 in the data
+        ' layer; consults (Source "held") come from no batch and keep reporttype 0.
+        Dim type As Integer = If(reporttype = 2, 2, 1)
         Dim pathid As Integer = currPath
-        If reporttype = 1 Then pathid = DataService.GetPathtexts(currPath).Rows(0)("PathID")
-        histcodes = SortHistcodes(Split(GetHistcodesEx(currPath, reporttype, DataService.GetHistologyIndexedText(pathid, 0, reporttype), DataService.GetNegatedHistologies(pathid, 0, reporttype)), ":"), True)
-        psites = GetSitecodesEx(currPath, reporttype, DataService.GetSiteIndexedText(pathid, 0, reporttype), DataService.GetNegatedSites(pathid, 0, reporttype)).Split(":"c)
+        If type = 1 Then pathid = DataService.GetPathtexts(currPath).Rows(0)("PathID")
+        histcodes = SortHistcodes(Split(GetHistcodesEx(currPath, type, DataService.GetHistologyIndexedText(pathid, 0, type), DataService.GetNegatedHistologies(pathid, 0, type)), ":"), True)
+        psites = GetSitecodesEx(currPath, type, DataService.GetSiteIndexedText(pathid, 0, type), DataService.GetNegatedSites(pathid, 0, type)).Split(":"c)
     End Sub
 
 End Class
