@@ -104,7 +104,8 @@ Public Class HtmlDocument
 
     Private Sub Append(ByVal text As String)
         If Not m_colors.Contains(CurrentColor()) Then m_colors.Add(CurrentColor())
-        ' Mono lays out a line badly where it is cut into many runs: a run starts only where the format changes.
+        ' Mono lays out a line badly where it is cut into many runs: a run starts only where the
+        ' format changes.
         Dim format As String = String.Format("\cf{0}\b{1} ", m_colors.IndexOf(CurrentColor()) + 1, If(CurrentBold(), "", "0"))
         If format <> m_format Then m_rtf.Append(format)
         m_format = format
