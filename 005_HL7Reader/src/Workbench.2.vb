@@ -424,6 +424,9 @@ Partial Public Class Workbench
             arrAbstractIDs = GetAbstracts(Me.lstMessages.SelectedItems(0).Text)
             reportuser = DataService.GetReportUser(Me.lstMessages.SelectedItems(0).Text)
 
+            ' Under Mono, clearing the pages while a field on them has the focus throws (the tab
+            ' control reads its removed selected page), so the tab control takes the focus first.
+            tababstracts.Focus()
             tababstracts.TabPages.Clear()
 
             ' Abstract IDs are read from index 1 upward, so element 0 of the returned array is
