@@ -346,6 +346,8 @@ Public Class GlobalSearch
 
     Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrint.Click
         Dim anItem As ListViewItem
+        ' One blank page takes every checked report; each report ends with a page break.
+        WebReport.WebBrowser1.Navigate("")
         For Each anItem In lstResult.Items
             If anItem.Checked = True Then
                 GetHTMLPathReportEx(WebReport, CInt(anItem.Text))
@@ -673,7 +675,6 @@ Public Class GlobalSearch
         Dim WebBrowser1 As WebBrowser = frm.WebBrowser1
         Dim DTMSH, dtorc, dtobr, dtprint As DataTable
 
-        WebBrowser1.Navigate("")
         curdoc = WebBrowser1.Document
 
         DTMSH = DataService.GetSegmentData("MSH", MSGID)
