@@ -29,6 +29,7 @@ Public Class HtmlDocument
     Private ReadOnly m_view As WebBrowser
     Private ReadOnly m_open As New List(Of Frame)
     Private m_pending As String = ""
+    Private m_held As String = ""
     Private m_skip As Integer
     Private m_last As Char = ControlChars.Lf
     Private ReadOnly m_rtf As New System.Text.StringBuilder
@@ -53,6 +54,11 @@ Public Class HtmlDocument
         Next
         AddText(s.Substring(pos))
         If m_rtf.Length = 0 Then Return
+        ' Mono shows RTF inserted after a paragraph end on the line before, so an ending paragraph
+        ' mark waits for the next Write.
+        m_rtf.Insert(0, m_held)
+        m_held = If(m_last = ControlChars.Lf, "\par ", "")
+        m_rtf.Length -= m_held.Length
         ' Mono's RichTextBox misplaces formatting set through the selection; inserted RTF it keeps.
         Dim colors As String = String.Concat(m_colors.ConvertAll(Function(c) String.Format("\red{0}\green{1}\blue{2};", c.R, c.G, c.B)))
         m_view.Select(m_view.TextLength, 0)

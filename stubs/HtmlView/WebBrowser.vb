@@ -19,6 +19,8 @@ Public Class WebBrowser
 
     ''' <summary>Any address gives a blank page, as "" (about:blank) does.</summary>
     Public Sub Navigate(ByVal url As String)
+        ' Mono's RichTextBox drops the bold of inserted RTF while it has no window.
+        If Not IsHandleCreated Then CreateHandle()
         Me.Clear()
         Me.BackColor = Color.White
         m_document = New HtmlDocument(Me)
