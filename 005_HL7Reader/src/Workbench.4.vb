@@ -329,7 +329,9 @@ Partial Public Class Workbench
                           Me.importid, 31, _
                           g_UserID, "deleted abstract")
             ' The tab is removed only after the delete and the log entry, so the tab strip matches
-            ' the stored abstracts.
+            ' the stored abstracts. Under Mono the tab control takes the focus first, as in
+            ' lstMessages_SelectedIndexChanged.
+            Me.tababstracts.Focus()
             Me.tababstracts.TabPages.Remove(Me.tababstracts.SelectedTab)
             MsgBox("Abstract has been deleted.")
         End If
