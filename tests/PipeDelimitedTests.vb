@@ -82,4 +82,22 @@ Public Class PipeDelimitedTests
         Assert.Equal("23 5 6 24 55", String.Join(" ", globals.datamap_pipe.Rows.Cast(Of DataRow).Select(Function(r) r("pipesequence").ToString)))
         Assert.Equal("5", Value("select displaysequence from pipepathdisplay where pipesequence = 55"))
     End Sub
+
+    <Fact>
+    Public Sub TheWorkbenchShowsTheChosenFieldsAndTheSectionsWithTheirMarkupAsFormatting()
+        TestDatabase.StartProgram("searchterms=Mark", "text_sections_to_search=PathFinalDiagnosis")
+        Process.ImportPipeFormattedPathReports(Records(1, 1), 2, ExceptionHandler.SkipMessage)
+        Dim list As Windows.Forms.ListView = frmWorkbench.lstMessages
+        frmWorkbench.lstMessages = Nothing
+        list.Items.Clear()
+        list.Handle.ToString()
+        list.Items.Add(Value("select msgid from parsedpipedpathreport")).Selected = True
+        frmWorkbench.lstMessages = list
+        Dim view As New WebBrowser
+
+        GetType(Workbench).GetMethod("GetHTMLPipedPathReport", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frmWorkbench, {view})
+
+        Assert.Equal("Path Report Number: " & vbTab & "VP26-0102" & vbLf & "Name--Last: " & vbTab & "GREEN" & vbLf & "Name--First: " & vbTab & "CAROL" & vbLf &
+                     "Path Date Spec Collection: " & vbTab & "20260304" & vbLf & "Final Diagnosis: " & vbTab & "Breast, left, core biopsy: invasive ductal carcinoma.", view.Text.Trim())
+    End Sub
 End Class

@@ -107,7 +107,9 @@ Partial Public Class Workbench
                 sb.Append(ritem("NAACCRItemName") & ": ")
                 sb.Append("</td>")
                 sb.Append("<td valign='bottom' width='70%'>")
-                sb.Append(System.Net.WebUtility.HtmlEncode(Convert.ToString(IIf(IsDBNull(rcase.Item(ritem("DataFieldName"))), "", rcase.Item(ritem("DataFieldName"))))))
+                Dim value As String = Convert.ToString(IIf(IsDBNull(rcase.Item(ritem("DataFieldName"))), "", rcase.Item(ritem("DataFieldName"))))
+                ' The import stores the text sections (pipe sequences 54 to 61) with their markup.
+                sb.Append(IIf(ritem("PIPESEQUENCE") >= 54 And ritem("PIPESEQUENCE") <= 61, value, System.Net.WebUtility.HtmlEncode(value)))
                 sb.Append("</td>")
                 sb.Append("</tr>")
             Next
