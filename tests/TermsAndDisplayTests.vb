@@ -134,6 +134,26 @@ Public Class TermsAndDisplayTests
     End Sub
 
     <Fact>
+    Public Sub AFieldMovedUpAboveASectionHeaderIsSavedInTheSectionAbove()
+        TestDatabase.StartProgram()
+        Dim f As New SelectAbstractFields
+        f.Show()
+        For Each item As ListItem In f.lstFields.Items
+            If item.Value = "70" Then f.lstFields.SelectedItem = item
+        Next
+        f.btnAdd.PerformClick()
+        f.lstSelectedFields.SelectedIndex = f.lstSelectedFields.Items.Count - 1
+
+        For i As Integer = 1 To 3
+            f.btnUp.PerformClick()
+        Next
+        f.btnSave.PerformClick()
+
+        Dim row As DataRow = globals.DataService.GetUserSelectedAbstractFields.Select("naaccr_item_no = 70")(0)
+        Assert.Equal("10|Tumor", row("sequence") & "|" & row("section"))
+    End Sub
+
+    <Fact>
     Public Sub AnElementRemovedFromTheHL7DisplayLeavesTheReportView()
         TestDatabase.StartProgram()
         Assert.Equal(1, globals.vwdatamap_pid.ToTable.Select("hl7element = 'PID.3.1'").Length)

@@ -113,7 +113,8 @@ Public Class SelectAbstractFields
 
     Private Sub btnUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUp.Click
         Dim cntr As Integer
-        For Each cntr In lstSelectedFields.SelectedIndices
+        ' Copied first, as in btnDown_Click: under Mono, enumerating SelectedIndices while items move throws.
+        For Each cntr In New ArrayList(lstSelectedFields.SelectedIndices)
             If cntr > 0 Then
                 Dim obj As Object = lstSelectedFields.Items(cntr)
                 lstSelectedFields.Items.RemoveAt(cntr)
