@@ -424,6 +424,9 @@ Partial Public Class Workbench
             arrAbstractIDs = GetAbstracts(Me.lstMessages.SelectedItems(0).Text)
             reportuser = DataService.GetReportUser(Me.lstMessages.SelectedItems(0).Text)
 
+            ' Focus leaves the pages first: under Mono, removing the page that holds the focused
+            ' field makes the emptied tab control read its old selected tab, which throws.
+            tababstracts.Focus()
             tababstracts.TabPages.Clear()
 
             ' Abstract IDs are read from index 1 upward, so element 0 of the returned array is
