@@ -105,6 +105,20 @@ Public Class AbstractTests
     End Sub
 
     <Fact>
+    Public Sub TheBehaviorIsChosenFromItsListWhenSavedAndWhenTheSuggestedHistologyHasOne()
+        Dim page As TabPage = OpenAbstract()
+        Dim behavior As ComboBox = CType(Field(page, "523"), ComboBox)
+        ' The import autocoded and saved behaviour 3.
+        Assert.Equal("3", behavior.SelectedValue)
+
+        behavior.SelectedIndex = 0
+        histcodes = New String() {"8140/3 - Adenocarcinoma, NOS"}
+        GetType(Workbench).GetMethod("bw_RunWorkerCompleted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frmWorkbench, {Nothing, Nothing})
+
+        Assert.Equal("3", behavior.SelectedValue)
+    End Sub
+
+    <Fact>
     Public Sub TheCriticalCheckPassesWithOnlyNoncriticalFieldsEmpty()
         Dim page As TabPage = OpenAbstract()
         Dim msgid As Integer = CInt(frmWorkbench.lstMessages.SelectedItems(0).Text)

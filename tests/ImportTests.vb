@@ -35,9 +35,18 @@ End Class
 ''' <summary>
 ''' NegEx's rules as the import uses them: a negation phrase negates a cancer term within its word
 ''' window only; a message that breaks a saved validation rule is logged, and skipped when the
-''' error handling says so.
+''' error handling says so; a skipped message is stored once, and the next message of the batch is
+''' imported in full.
 ''' </summary>
 Public Class ImportRulesTests
+
+    ''' <summary>A file of the given messages (0 to 2) of tests/data/reports.hl7, in that order.</summary>
+    Private Shared Function Messages(ByVal ParamArray picked() As Integer) As String
+        Dim all() As String = IO.File.ReadAllText(IO.Path.Combine(TestDatabase.Folder, "data", "reports.hl7")).Split(New String() {"MSH|"}, StringSplitOptions.RemoveEmptyEntries)
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, String.Concat(picked.Select(Function(i) "MSH|" & all(i))))
+        Return file
+    End Function
 
     <Fact>
     Public Sub NegationReachesOnlyTermsWithinItsWindow()
@@ -66,5 +75,42 @@ Public Class ImportRulesTests
         Assert.StartsWith("ISPRIORDATE:PID.7 value = 20991231 is not prior to", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select errormessage from errorslog where errorcode = 1")))
         Assert.Equal(0L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr where pathreportnumber = 'SP26-0001'")))
         Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr where pathreportnumber = 'SP26-0002'")))
+    End Sub
+
+    <Fact>
+    Public Sub AOneMessageFileWhoseMessageIsSkippedIsStoredOnce()
+        TestDatabase.StartProgram("searchterms=Mark")
+        Dim file As String = Messages(0)
+        IO.File.WriteAllText(file, Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(file), "PID\|[^\r]*\r", ""))
+
+        Assert.True(Process.Import(file, True))
+
+        Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from hl7messages")))
+        Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from errorslog where errormessage like 'PID segment missing%'")))
+    End Sub
+
+    <Fact>
+    Public Sub AfterAMessageSkippedForAMissingItemTheNextIsAbstractedAndAutocoded()
+        TestDatabase.StartProgram("searchterms=Mark", "Autocode=yes", "IgnorePunctuationForSearch=yes",
+            "text_sections_to_search=PathFinalDiagnosis", "texts_for_autocode=PathFinalDiagnosis")
+        TestDatabase.Scalar(globals.g_con, "update exceptionhandler set missingrequireddataitems = 2")
+        globals.Initialize()
+
+        Assert.True(Process.Import(Messages(2, 0), True))
+
+        Assert.Equal("C509|8140", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select site || '|' || histology from abstract where msgid = (select msgid from obr where pathreportnumber = 'SP26-0001')")))
+        Assert.Equal(0L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from abstract where msgid = (select msgid from obr where pathreportnumber = 'SP26-0003')")))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyItemUnderAnIsNotEmptyRuleAbortsTheBatchWhenSetTo()
+        TestDatabase.StartProgram("searchterms=Mark")
+        TestDatabase.Scalar(globals.g_con, "update exceptionhandler set dataitemvalidation = 1")
+        TestDatabase.Scalar(globals.g_con, "insert into validationrules (dataitem, validationfunction, functionparameter, itemusage) values ('PID.2', 'ISNOTEMPTY', '', 'R')")
+        globals.Initialize()
+
+        Assert.False(Process.Import(Messages(0, 1), True))
+
+        Assert.Equal(0L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from hl7messages")))
     End Sub
 End Class

@@ -40,6 +40,7 @@ Public Class PipeDelimitedTests
         Assert.Contains("invasive <font color='red'>ductal carcinoma</font>.", Value("select pathfinaldiagnosis from parsedpipedpathreport where msgid = " & breast))
         Assert.Equal("Palpable mass, left breast.", Value("select pathclinicalhistory from parsedpipedpathreport where msgid = " & breast))
         Assert.Equal("Breast core biopsy.", Value("select pathtextdiagnosis from parsedpipedpathreport where msgid = " & breast).Trim())
+        Assert.Equal("cT2 N0", Value("select textstaging from parsedpipedpathreport where msgid = " & breast))
         Assert.Equal("VP26-0102", Value("select trim(substr(abstract, 6651, 15)) from abstract where msgid = " & breast))
     End Sub
 

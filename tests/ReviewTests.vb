@@ -61,6 +61,20 @@ Public Class ReviewTests
     End Sub
 
     <Fact>
+    Public Sub ReportsMarkedByHandAreCountedAndRemovedByTheirNewReportability()
+        Dim importid As Integer
+        Dim msg = ImportSample(importid)
+        Dim ds As Object = globals.DataService
+        ' Non-reportable with a reason, and the report the import found non-reportable back to review.
+        ds.MarkPathReportNonreportableManually(msg("SP26-0003"), "Outside the registry's area")
+        ds.MarkPathReportReportableManually(msg("SP26-0002"), "")
+
+        Assert.Equal(1, CInt(ds.GetBatchInfo().Rows(0)("Nonreportable")))
+        Assert.Equal(1, CInt(ds.DeleteNonreportables()))
+        Assert.Equal("SP26-0001,SP26-0002", Value("select group_concat(pathreportnumber) from (select pathreportnumber from obr order by 1)"))
+    End Sub
+
+    <Fact>
     Public Sub AConsultIsListedForTheUserItIsHeldForUntilItGoesBackToReview()
         Dim importid As Integer
         Dim msg = ImportSample(importid)

@@ -51,6 +51,11 @@ Public Class SearchTests
             rows.Add(String.Join(" ", item.Text, item.SubItems(1).Text, item.SubItems(3).Text, item.SubItems(7).Text))
         Next
         Assert.Equal({"1 1 SP26-0001 Smith", "4 2 SP26-0101 Smith"}, rows)
+
+        form.txtLastName.Text = ""
+        form.txtMRN.Text = "MRN1002"
+        form.btnSearch.PerformClick()
+        Assert.Equal({"2", "5"}, form.lstResult.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).OrderBy(Function(t) t))
         form.Dispose()
     End Sub
 

@@ -64,11 +64,15 @@ Public Class TermsAndDisplayTests
         pick("malignancy")
         f.txtSearch.Text = "malignant neoplasm"
         f.btnUpdate.PerformClick()
+        pick("lymphoma")
+        f.txtHistology.Text = "9591"
+        f.btnUpdate.PerformClick()
         f.Close()
 
         Assert.Equal("C508", Value("select sitecode from search_terms_sites where searchterm = 'breast'"))
         Assert.Equal("adenocarcinoma|8140", Value("select searchterm || '|' || histology_code from search_terms_combined where emarcid = 1"))
         Assert.Equal("malignant neoplasm|18", Value("select searchterm || '|' || length from search_terms_combined where emarcid = 7"))
+        Assert.Equal("9591", Value("select histology_code from search_terms_combined where searchterm = 'lymphoma'"))
     End Sub
 
     <Fact>

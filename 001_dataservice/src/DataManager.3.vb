@@ -281,6 +281,9 @@ Public Shared Sub MarkPathReportNonreportableManually(ByVal MsgID As Integer, By
     End If
     cmd.ExecuteNonQuery()
 
+    cmd.CommandText = "update HL7Messages set reportabilitystatus = 5 where MsgID = " & MsgID
+    cmd.ExecuteNonQuery()
+
     If Comment <> "" Then
         cmd.CommandText = "update HL7Messages set notes = '" & Replace(Comment, "'", "''") & "' where MsgID = " & MsgID
         cmd.ExecuteNonQuery()
@@ -332,7 +335,7 @@ Public Shared Sub MarkPathReportReportable(ByVal MsgID As Integer, ByVal Comment
 End Sub
 
     Public Shared Sub MarkPathReportReportableManually(ByVal MsgID As Integer, ByVal Comment As String)
-        Dim cmd As New OleDbCommand("update HL7Messages set processingstatus = 0, notes = '" & Replace(Comment, "'", "''") & "' where MsgID = " & MsgID)
+        Dim cmd As New OleDbCommand("update HL7Messages set reportabilitystatus = 6, processingstatus = 0, notes = '" & Replace(Comment, "'", "''") & "' where MsgID = " & MsgID)
         If Not m_oTran Is Nothing Then
             cmd.Transaction = m_oTran
         End If

@@ -285,7 +285,7 @@ Partial Public Class DataManager
             ' branches are exclusive, so the parameters of one never leak into the other.
             If Type = 1 Then
                 command.CommandText = "update search_terms_combined set searchterm = ?, " & _
-                    "Histology = ?, " & _
+                    "histology_code = ?, " & _
                     "length = " & Len(ToTerm).ToString & ", behavior = ? where eMaRCID = " & ID.ToString
                 ' The SET placeholders are term, histology, behaviour in that order, and the
                 ' parameters must follow it.

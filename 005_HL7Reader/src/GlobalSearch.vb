@@ -34,6 +34,12 @@ Public Class GlobalSearch
         dtcriteria.Rows.Add(drcriteria)
 
         drcriteria = dtcriteria.NewRow
+        drcriteria("Field") = "PID.MedicalRecordNumber"
+        drcriteria("SearchType") = 2
+        drcriteria("Value1") = txtMRN.Text
+        dtcriteria.Rows.Add(drcriteria)
+
+        drcriteria = dtcriteria.NewRow
         drcriteria("Field") = "BirthDate"
         drcriteria("SearchType") = 6
         drcriteria("Value1") = txtDOB1.Text

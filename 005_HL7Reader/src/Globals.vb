@@ -390,6 +390,9 @@ Module globals
                         Color.FromArgb(rowFields("backcolor"))
                     End If
 
+                    ' Under Mono a list binds only to a binding context that it has when its data
+                    ' source is set, and the page is not on the form yet.
+                    cboLookUp.BindingContext = New BindingContext
                     ' A failed lookup load is ignored and leaves the dropdown without items.
                     Try
                         cboLookUp.DataSource = DataService.GetLookupTable(rowFields("PromptingValue"))

@@ -28,6 +28,8 @@ Module Process
         Dim PathFinalDx, PathTextDx, PathClinicalHx, PathNatureOfSpec As String
         Dim Grosspathology, Micropathology, CommentSection, SupplReports As String
         Dim batchcode As String = ""
+        ' Each message starts with no pending error handling.
+        ErrorHandle = Nothing
         ihist = 0
         isite = 0
         Nonreportables = 0
@@ -446,7 +448,7 @@ L0:
                             Case 1 ' ExceptionHandler.AbortBatch
                                 Throw New Exception("Invalid message")
                             Case 2 'ExceptionHandler.SkipMessage
-                                GoTo L0
+                                GoTo L2
                         End Select
                     End If
                     If Not ValidationRules.ValidateMessage(MSGID, g_objHL7Parser, dtCodes, dtErrors) Then
@@ -455,7 +457,7 @@ L0:
                                 Throw New ExceptionInvalidDataItem("Invalid data item")
 
                             Case 2 ' ExceptionHandler.SkipMessage
-                                GoTo L0
+                                GoTo L2
                         End Select
                     End If
 
@@ -1055,6 +1057,9 @@ L3:
                                         Case 60
                                             'supplemental reports
                                             dtrow(drv("datafieldname")) = MarkupCancerTermsEx(g_sParsedTextWithoutIDs(0).Split(Chr(11))(7), g_sNegatedFilterTerms(0), "HTML")
+                                        Case 61
+                                            'text staging, not a searched section
+                                            dtrow(drv("datafieldname")) = Trim(PathMessage(l))
                                     End Select
 
 

@@ -178,6 +178,7 @@ Public Class ValidationRules
                     End If
                 Case "ISNOTEMPTY"
                     If Val = "" Then
+                        ErrCount += 1
                         dr("Error") = dr("dataitem") & " is empty"
                         dr("FunctionName") = FunctionName
                         'write error record to the db

@@ -34,6 +34,7 @@ Public Class WebBrowser
 
     ''' <summary>
     ''' Prints the page without a dialog, as WebBrowser.Print does, page by page through FormatRange.
+    ''' With no printer installed it prints nothing, and the program goes on.
     ''' </summary>
     Public Sub Print()
         Dim printDoc As New PrintDocument
@@ -44,6 +45,9 @@ Public Class WebBrowser
                 e.HasMorePages = m_nFirstCharOnPage < TextLength
             End Sub
         AddHandler printDoc.EndPrint, Sub(sender, e) FormatRangeDone()
-        printDoc.Print()
+        Try
+            printDoc.Print()
+        Catch ex As InvalidPrinterException
+        End Try
     End Sub
 End Class

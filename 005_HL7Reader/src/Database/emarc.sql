@@ -47,6 +47,7 @@ CREATE TABLE reportelements (dataelement TEXT COLLATE NOCASE);
 CREATE TABLE obxtextmap (obxtext TEXT COLLATE NOCASE, naaccrtext INTEGER);
 CREATE TABLE rpsites (value TEXT COLLATE NOCASE, label TEXT COLLATE NOCASE);
 CREATE TABLE histology3 (value TEXT COLLATE NOCASE, label TEXT COLLATE NOCASE);
+CREATE TABLE behavior3 (value TEXT COLLATE NOCASE, label TEXT COLLATE NOCASE);
 
 -- Search terms, negation and autocoding
 CREATE TABLE search_terms_combined (emarcid INTEGER, naaccr_term_type INTEGER, searchterm TEXT COLLATE NOCASE, histology_code TEXT COLLATE NOCASE, histology TEXT COLLATE NOCASE, behavior TEXT COLLATE NOCASE, length INTEGER, emarc_filtering INTEGER, registry_filtering INTEGER, emarc_reportability INTEGER, registry_reportability INTEGER);
@@ -115,7 +116,7 @@ INSERT INTO naaccrtable (naaccr_item_no, fieldname, description, prompting, prom
  (400, 'primarysite', 'Primary Site', 'F', 'rpsites', 291, 294, 4, 'L'),
  (410, 'laterality', 'Laterality', 'F', '', 295, 295, 1, 'L'),
  (522, 'histology', 'Histologic Type ICD-O-3', 'F', 'histology3', 301, 304, 4, 'L'),
- (523, 'behavior', 'Behavior Code ICD-O-3', 'F', '', 305, 305, 1, 'L'),
+ (523, 'behavior', 'Behavior Code ICD-O-3', 'T', 'behavior3', 305, 305, 1, 'L'),
  (440, 'grade', 'Grade', 'F', '', 306, 306, 1, 'L'),
  (2230, 'namelast', 'Name--Last', 'F', '', 2000, 2024, 25, 'L'),
  (2240, 'namefirst', 'Name--First', 'F', '', 2025, 2038, 14, 'L'),
@@ -183,3 +184,4 @@ INSERT INTO abstractfields (naaccr_item_no, sequence, section, defaultvalue, cri
  (7320, 11, 'Pathology report', '', 0, '', '', '');
 INSERT INTO rpsites (value, label) VALUES ('C180', 'Cecum'), ('C187', 'Sigmoid colon'), ('C189', 'Colon, NOS'), ('C341', 'Upper lobe, lung'), ('C349', 'Lung, NOS'), ('C440', 'Skin of lip, NOS'), ('C449', 'Skin, NOS'), ('C504', 'Upper-outer quadrant of breast'), ('C509', 'Breast, NOS'), ('C619', 'Prostate gland'), ('C719', 'Brain, NOS');
 INSERT INTO histology3 (value, label) VALUES ('8000', 'Neoplasm, malignant'), ('8010', 'Carcinoma, NOS'), ('8070', 'Squamous cell carcinoma, NOS'), ('8090', 'Basal cell carcinoma, NOS'), ('8140', 'Adenocarcinoma, NOS'), ('8500', 'Infiltrating duct carcinoma, NOS'), ('8720', 'Malignant melanoma, NOS'), ('9590', 'Malignant lymphoma, NOS');
+INSERT INTO behavior3 (value, label) VALUES ('0', 'Benign'), ('1', 'Uncertain whether benign or malignant'), ('2', 'In situ'), ('3', 'Malignant');
