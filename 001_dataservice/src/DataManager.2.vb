@@ -63,6 +63,7 @@ Partial Public Class DataManager
                         dr("Consult") = dr2("recordcount")
                     Case hl7messageprocessingstatus.Nonreportable
                     Case hl7messageprocessingstatus.Exported
+                        dr("Exported") = dr2("recordcount")
                     Case hl7messageprocessingstatus.NotReportable
 
                 End Select
@@ -103,7 +104,7 @@ Partial Public Class DataManager
             dt.Columns.Add(New DataColumn("fDxDate", Type.GetType("System.DateTime")))
             dt.Columns.Add(New DataColumn("fImportDate", Type.GetType("System.DateTime")))
             For Each dr As DataRow In dt.Rows
-                Dim ds As String = dr("PATHDATESPECCOLLECTION")
+                Dim ds As String = dr("PATHDATESPECCOLLECTION").ToString()
 
                 ' Only the first 8 characters are kept and read as yyyyMMdd, so any time part
                 ' after the date is dropped.
@@ -124,9 +125,9 @@ Partial Public Class DataManager
 
 
         Catch ex As Exception
-            ' The error is shown and not rethrown, so the caller gets whatever rows were filled
-            ' before the failure.
+            ' The error is shown and then passed to the caller.
             MsgBox(ex.Message)
+            Throw
         End Try
         cmd.Dispose()
         adp.Dispose()
@@ -154,7 +155,7 @@ Partial Public Class DataManager
             dt.Columns.Add(New DataColumn("fDxDate", Type.GetType("System.DateTime")))
             dt.Columns.Add(New DataColumn("fImportDate", Type.GetType("System.DateTime")))
             For Each dr As DataRow In dt.Rows
-                Dim ds As String = dr("PATHDATESPECCOLLECTION")
+                Dim ds As String = dr("PATHDATESPECCOLLECTION").ToString()
 
                 ds = Mid(ds, 1, 8)
 
@@ -170,6 +171,7 @@ Partial Public Class DataManager
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         End Try
         cmd.Dispose()
         adp.Dispose()
@@ -406,15 +408,15 @@ Partial Public Class DataManager
         If Type = ReportType.Path Then
             ' The values are added in the same order as the ? placeholders. Nothing texts are
             ' stored as empty strings.
-            cmd.CommandText = "update obxcombinedtexts set filterindexedtext = ? , negatedhistologies = ? where pathid = ? and spmid = ?"
+            cmd.CommandText = "update obxcombinedtexts set filterindexedtext = ? , negatedfilters = ? where pathid = ? and spmid = ?"
             cmd.Parameters.AddWithValue("@filterindexedtext", If(IndexedText, ""))
-            cmd.Parameters.AddWithValue("@negatedhistologies", If(NegatedTerms, ""))
+            cmd.Parameters.AddWithValue("@negatedfilters", If(NegatedTerms, ""))
             cmd.Parameters.AddWithValue("@pathid", pathid)
             cmd.Parameters.AddWithValue("@spmid", spmid)
         Else
-            cmd.CommandText = "update parsedpipedpathreport set filterindexedtext = ? , negatedhistologies = ? where msgid = ?"
+            cmd.CommandText = "update parsedpipedpathreport set filterindexedtext = ? , negatedfilters = ? where msgid = ?"
             cmd.Parameters.AddWithValue("@filterindexedtext", If(IndexedText, ""))
-            cmd.Parameters.AddWithValue("@negatedhistologies", If(NegatedTerms, ""))
+            cmd.Parameters.AddWithValue("@negatedfilters", If(NegatedTerms, ""))
             cmd.Parameters.AddWithValue("@msgid", pathid)
         End If
 
