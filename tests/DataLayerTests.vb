@@ -51,4 +51,17 @@ Public Class DataLayerTests
         Next
         Assert.Equal(1L, CLng(TestDatabase.Scalar(con, "select count(*) from importlog")))
     End Sub
+
+    <Fact>
+    Public Sub SaveAbstractTakesTheCodesFromTheirColumnsWhateverQuotesComeBefore()
+        Dim record As String = Space(6694)
+        Mid(record, 150, 13) = "Coeur d'Alene"
+        Mid(record, 291, 4) = "C504"
+        Mid(record, 301, 5) = "81403"
+
+        Dim absrefid As Integer = dataservice.DataManager.SaveAbstract(record, "", 1, True)
+
+        Assert.Equal("C504|8140|3", Convert.ToString(TestDatabase.Scalar(con, "select site || '|' || histology || '|' || behavior from abstract where absrefid = " & absrefid)))
+        Assert.Equal(record, Convert.ToString(TestDatabase.Scalar(con, "select abstract from abstract where absrefid = " & absrefid)))
+    End Sub
 End Class

@@ -22,13 +22,13 @@ Partial Public Class DataManager
         Dim Histology As String
         Dim Laterality As String
 
-        Abstract = Replace(Abstract, "'", "''")
         Comment = Replace(Comment, "'", "''")
         Site = Mid(Abstract, 291, 4)
         Histology = Mid(Abstract, 301, 4)
         Behavior = Mid(Abstract, 305, 1)
         Grade = Mid(Abstract, 306, 1)
         Laterality = Mid(Abstract, 295, 1)
+        Abstract = Replace(Abstract, "'", "''")
         cmd = New OleDbCommand
         cmd.Connection = m_con
         If Not m_oTran Is Nothing Then
@@ -193,7 +193,7 @@ Partial Public Class DataManager
         If m_con.ConnectionString.Contains("Microsoft.Jet.OLEDB") Then
             da.SelectCommand = New OleDbCommand("select ErrorsLog.msgid as MessageID, LabName as ""Sending Facility"", ErrorMessage as Message, cstr(ErrorsLog.ErrorCode) +  ' - '  + ErrorCode.Description as ""Error Type"", ErrorsLog.StampDateTime as ""Stamp Date/Time"" from errorslog, errorcode, HL7Messages, Importlog where ErrorsLog.ErrorCode = ErrorCode.ErrCode and ErrorsLog.MsgID = HL7Messages.MsgID and HL7Messages.ImportID = ImportLog.ImportID and Importlog.importid = " & MSGID, m_con)
         Else
-            da.SelectCommand = New OleDbCommand("select ErrorsLog.msgid as MessageID, LabName as ""Sending Facility"", ErrorMessage as Message, convert(varchar(1), ErrorsLog.ErrorCode) +  ' - '  + ErrorCode.Description as ""Error Type"", ErrorsLog.StampDateTime as ""Stamp Date/Time"" from errorslog, errorcode, HL7Messages, Importlog where ErrorsLog.ErrorCode = ErrorCode.ErrCode and ErrorsLog.MsgID = HL7Messages.MsgID and HL7Messages.ImportID = ImportLog.ImportID and Importlog.importid = " & MSGID, m_con)
+            da.SelectCommand = New OleDbCommand("select ErrorsLog.msgid as MessageID, LabName as ""Sending Facility"", ErrorMessage as Message, convert(varchar(11), ErrorsLog.ErrorCode) +  ' - '  + ErrorCode.Description as ""Error Type"", ErrorsLog.StampDateTime as ""Stamp Date/Time"" from errorslog, errorcode, HL7Messages, Importlog where ErrorsLog.ErrorCode = ErrorCode.ErrCode and ErrorsLog.MsgID = HL7Messages.MsgID and HL7Messages.ImportID = ImportLog.ImportID and Importlog.importid = " & MSGID, m_con)
         End If
         Try
             da.Fill(ds, "loginfo")
@@ -302,6 +302,12 @@ Public Shared Sub MarkPathReportNocancer(ByVal MsgID As Integer, ByVal Comment A
 
     cmd.CommandText = "update HL7Messages set processingstatus = 5 where MsgID = " & MsgID
     cmd.ExecuteNonQuery()
+
+    If Comment <> "" Then
+        cmd.CommandText = "update HL7Messages set notes = ? where MsgID = " & MsgID
+        cmd.Parameters.AddWithValue("@notes", Comment)
+        cmd.ExecuteNonQuery()
+    End If
     cmd.Dispose()
 
 End Sub
