@@ -265,6 +265,8 @@ Partial Public Class DataManager
             Return absrefID
 
         Catch ex As Exception
+            If Not rst Is Nothing AndAlso Not rst.IsClosed Then rst.Close()
+            cmd.Dispose()
             Throw ex
         End Try
     End Function
@@ -395,7 +397,7 @@ Partial Public Class DataManager
                 pathfield = r("pathfield")
                 ' PipeSeq is 1-based, and entries outside the message array are skipped.
                 seqno = r("PipeSeq") - 1
-                If seqno >= 0 And seqno < UBound(Message) Then
+                If seqno >= 0 And seqno <= UBound(Message) Then
                     val = Translate(Message(seqno), pathfield, "pipedelimitedmap")
                     Mid(absttxt, r("columnstart"), r("fieldlength")) = val
                 End If
@@ -493,6 +495,7 @@ Partial Public Class DataManager
         rst = cmd.ExecuteReader
         ' An empty queue returns "" and leaves Payloadname and ID unchanged.
         If Not rst.Read Then
+            rst.Close()
             Return ""
         End If
 

@@ -43,6 +43,12 @@ Public Class OleDbDataReader
         End Get
     End Property
 
+    Public ReadOnly Property IsClosed As Boolean
+        Get
+            Return m_closed
+        End Get
+    End Property
+
     Public ReadOnly Property FieldCount As Integer
         Get
             Return m_table.Columns.Count
