@@ -26,7 +26,7 @@ Partial Public Class DataManager
         Catch ex As Exception
             Throw ex
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             objCommand.Dispose()
         End Try
 
@@ -51,7 +51,7 @@ Partial Public Class DataManager
         Catch ex As Exception
             Throw ex
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             objCommand.Dispose()
         End Try
 
@@ -76,7 +76,7 @@ Partial Public Class DataManager
         Catch ex As Exception
             Throw ex
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             objCommand.Dispose()
         End Try
 
@@ -102,7 +102,7 @@ Partial Public Class DataManager
         Catch ex As Exception
             Throw ex
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             objCommand.Dispose()
         End Try
     End Function
@@ -139,7 +139,7 @@ Partial Public Class DataManager
             chrr = Parameter.Substring(counter, 1)
             If counter = Parameter.Length - 1 Then
                 If BeginLoc >= 0 And EndLoc >= 0 Then
-                    NewParameter = Parameter.Substring(BeginLoc, EndLoc)
+                    NewParameter = Parameter.Substring(BeginLoc, EndLoc - BeginLoc + 1)
                     Count = Count + 1
                     ReDim Preserve Parameters(Count)
                     Parameters(Count - 1) = NewParameter
@@ -170,7 +170,7 @@ Partial Public Class DataManager
 
             If counter = Parameter.Length - 1 Then
                 If BeginLoc >= 0 And EndLoc >= 0 Then
-                    NewParameter = Parameter.Substring(BeginLoc, EndLoc)
+                    NewParameter = Parameter.Substring(BeginLoc, EndLoc - BeginLoc + 1)
                     Count = Count + 1
                     ReDim Preserve Parameters(Count)
                     Parameters(Count - 1) = NewParameter
@@ -189,7 +189,7 @@ Partial Public Class DataManager
             End If
 
             If BeginLoc >= 0 And EndLoc >= 0 Then
-                NewParameter = Parameter.Substring(BeginLoc, EndLoc)
+                NewParameter = Parameter.Substring(BeginLoc, EndLoc - BeginLoc + 1)
                 Count = Count + 1
                 ReDim Preserve Parameters(Count)
                 Parameters(Count - 1) = NewParameter
@@ -223,7 +223,10 @@ Partial Public Class DataManager
         UpdateCommand.ExecuteNonQuery()
 
         UpdateCommand.CommandText = "select count(*) from reasonnonreportable where reason = ?"
-        If UpdateCommand.ExecuteScalar() > 0 Then Exit Sub
+        If UpdateCommand.ExecuteScalar() > 0 Then
+            UpdateCommand.Dispose()
+            Exit Sub
+        End If
         UpdateCommand.CommandText = "insert into reasonnonreportable values (?)"
         UpdateCommand.ExecuteNonQuery()
         UpdateCommand.Dispose()
@@ -609,16 +612,16 @@ Partial Public Class DataManager
         DeleteCommand.CommandText = "delete from abstract where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
         DeleteCommand.ExecuteNonQuery()
 
+        'delete log
+        DeleteCommand.CommandText = "delete from useractionlog where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
+        DeleteCommand.ExecuteNonQuery()
+
         'delete hl7message
         DeleteCommand.CommandText = "delete from hl7messages where importid = " & BatchID
         DeleteCommand.ExecuteNonQuery()
 
         'delete log
         DeleteCommand.CommandText = "delete from importlog where importid = " & BatchID
-        DeleteCommand.ExecuteNonQuery()
-
-        'delete log
-        DeleteCommand.CommandText = "delete from useractionlog where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
         DeleteCommand.ExecuteNonQuery()
 
         DeleteCommand.Dispose()
