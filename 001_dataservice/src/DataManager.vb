@@ -148,6 +148,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateSearchTermsCombinedID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -166,6 +167,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateSearchTermsSiteID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -184,6 +186,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateSPMID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -202,6 +205,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateErrorID" & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -220,6 +224,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateAbsrefID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -238,6 +243,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateImportID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -256,6 +262,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateOBXID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -274,6 +281,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdatePathID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -292,6 +300,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateRoleID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -310,6 +319,7 @@ Partial Public Class DataManager
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("GetUpdateAuthorizationID" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -320,10 +330,13 @@ Partial Public Class DataManager
 
     Public Shared Sub SaveSelectedPathFields(ByVal dt As DataTable)
         Dim cmd As OleDbCommand = New OleDbCommand
+        Dim oTran As OleDbTransaction = Nothing
         cmd.Connection = m_con
         Try
-            ' The delete and the inserts run outside any transaction. A failure partway leaves
-            ' only the rows inserted so far, and the error is shown rather than thrown.
+            ' The delete and the inserts run in one transaction. A failure partway rolls back
+            ' every change, and the error is shown and then thrown.
+            oTran = m_con.BeginTransaction()
+            cmd.Transaction = oTran
             cmd.CommandText = "delete from reportelements"
             cmd.ExecuteNonQuery()
             Dim r As DataRow
@@ -340,8 +353,13 @@ Partial Public Class DataManager
                 cmd.Parameters.AddWithValue("@dataelement", s)
                 cmd.ExecuteNonQuery()
             Next
+            oTran.Commit()
         Catch ex As Exception
+            If Not (oTran Is Nothing) Then
+                oTran.Rollback()
+            End If
             MsgBox("SaveSelectedPathFields" & vbNewLine & ex.Message)
+            Throw ex
         Finally
             cmd.Dispose()
         End Try
@@ -367,12 +385,13 @@ Partial Public Class DataManager
             ad.Fill(dt)
             Return dt
         Catch ex As Exception
-            ' After a failure the function returns Nothing, not an empty table.
+            ' After a failure the function returns the table as it stands, not Nothing.
             MsgBox("GetAllAbstractFields" & vbNewLine & ex.Message)
         Finally
             cmd.Dispose()
             ad.Dispose()
         End Try
+        Return dt
     End Function
 
     Public Shared Function GetUserSelectedAbstractFields() As DataTable
