@@ -1144,9 +1144,6 @@ Public Class DataManager
       Mid(Abstract, 413, 3) = UserID
       dtr.Close()
 
-      'Replace single quote with double single quote in the abstract
-      Abstract = Replace(Abstract, "'", "''")
-
       'Insert a new abstract
       Dim strSQL As String = String.Empty
       strSQL = " BEGIN " & _
@@ -1186,7 +1183,7 @@ Public Class DataManager
         target = CStr(row("NAACCR_Item_No"))
         field = CStr(row("pathfield"))
         obxsegmentstart = CInt(row("PipeSeq") - 1) 'array indexing starts with zero in .net
-        If obxsegmentstart >= 0 And obxsegmentstart < UBound(Message) Then
+        If obxsegmentstart >= 0 And obxsegmentstart <= UBound(Message) Then
           value = Translate(Message(obxsegmentstart), field, "pipedelimitedmap")
           Mid(Abstract, CInt(row("columnstart")), CInt(row("fieldlength"))) = value
         End If
@@ -1203,9 +1200,6 @@ Public Class DataManager
       Mid(Abstract, 19, 1) = "B" 'Export Blank
       Mid(Abstract, 413, 3) = UserID
 
-
-      'Replace single quote with double single quote in the abstract
-      Abstract = Replace(Abstract, "'", "''")
 
       'Insert a new abstract
       AbsrefID = CInt(GetUpdateAbsrefID())
@@ -1280,7 +1274,7 @@ Public Class DataManager
     strsqlGet &= " FROM " & Queue & " ewq "
     strsqlGet &= " WHERE coalesce(ewq.APPLICATIONSTATUS,'null') = 'null' AND "
     strsqlGet &= " SERVICE = :service1 AND "
-    strsqlGet &= " ewq.RECORDID = (SELECT MIN(ewq.RECORDID) "
+    strsqlGet &= " ewq.RECORDID = (SELECT MIN(ewq1.RECORDID) "
     strsqlGet &= " FROM " & Queue & " ewq1 "
     strsqlGet &= " WHERE coalesce(ewq1.APPLICATIONSTATUS,'null') = 'null' AND "
     strsqlGet &= " ewq1.SERVICE = :service2)"
@@ -1293,10 +1287,13 @@ Public Class DataManager
     Dim drReader As OracleDataReader
     drReader = cmd.ExecuteReader
     If drReader.Read = False Then
+      drReader.Close()
+      cmd.Dispose()
       Exit Function
     Else
       RecordID = CInt(drReader("RecordID"))
       Payloadname = CStr(drReader("payloadname"))
+      drReader.Close()
 
       If ServiceCode <> "" Then
         sqlstmt = "BEGIN" & " select payloadTextContent into :1 from " & Queue & " where recordid = " & RecordID.ToString & " ;end ;"
@@ -1317,10 +1314,12 @@ Public Class DataManager
       Else
         cmd.CommandText = "update " & Queue & " set applicationstatus = 'error: textpayload is null' where recordid = " & RecordID.ToString
         cmd.ExecuteNonQuery()
+        cmd.Dispose()
         Exit Function
       End If
 
       target = ic.Value
+      cmd.Dispose()
       Return target
     End If
   End Function
@@ -1842,7 +1841,7 @@ Public Class DataManager
     sr = New StreamReader(msg)
     Dim param As OracleParameter
     Dim message As String = sr.ReadToEnd
-    message = Replace(message, "'", "''")
+    sr.Close()
 
     sqlstmt = " BEGIN " & _
         " INSERT INTO testworkerqueue (recordid, messageid, payloadname, payloadtextcontent, service, action, arguments, frompartyid, messagerecipient, errorcode, errormessage, processingstatus, applicationstatus, encryption) VALUES (2, 1, 'test1', :1, 'ELR_HL7231', 'test', 'noarguments', '123', '234', '0','no error', '0', NULL, 'yes') ; end ;"
@@ -2470,7 +2469,7 @@ Public Class DataManager
     cmd.Parameters.Add("userid", UserID)
     cmd.Connection = m_con
 
-    cmd.ExecuteReader()
+    cmd.ExecuteNonQuery()
 
     cmd.Dispose()
   End Sub
@@ -2654,11 +2653,11 @@ Public Class DataManager
     cmd.ExecuteNonQuery()
     cmd.CommandText = "delete from abstract where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
     cmd.ExecuteNonQuery()
+    cmd.CommandText = "delete from useractionlog where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
+    cmd.ExecuteNonQuery()
     cmd.CommandText = "delete from hl7messages where importid = " & BatchID
     cmd.ExecuteNonQuery()
     cmd.CommandText = "delete from importlog where importid = " & BatchID
-    cmd.ExecuteNonQuery()
-    cmd.CommandText = "delete from useractionlog where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
     cmd.ExecuteNonQuery()
     cmd.Dispose()
 
@@ -2790,7 +2789,7 @@ Public Class DataManager
   End Function
 
   Public Shared Function GetAudit() As DataTable
-    Dim da As New OracleDataAdapter("select LOGID, MSGID AS RECORDID, ABSREFID, USERID, COMMENT AS EVENT, DATETIMESTAMP from useractionlog", m_con)
+    Dim da As New OracleDataAdapter("select LOGID, MSGID AS RECORDID, ABSREFID, USERID, ""COMMENT"" AS EVENT, DATETIMESTAMP from useractionlog", m_con)
     Dim dt As New DataTable
     da.Fill(dt)
     da.Dispose()
