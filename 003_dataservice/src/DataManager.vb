@@ -1004,13 +1004,16 @@ Public Class DataManager
         command.Connection = m_conPhinms
         Dim reader As SADataReader = command.ExecuteReader
         If Not reader.Read Then
+            reader.Close()
             Return ""
         End If
 
         Payloadname = If(IsDBNull(reader.Item("PayloadName")), "test.txt", reader.Item("PayloadName"))
         ID = reader.Item("RecordID")
 
-        Return reader.Item("PayloadTextContent")
+        Dim sPayload As String = reader.Item("PayloadTextContent")
+        reader.Close()
+        Return sPayload
     End Function
 
     Public Shared Sub SetPHINMSApplicationStatus(ByVal RecordID As Integer, ByVal Queue As String, ByVal Status As String)
@@ -1422,7 +1425,7 @@ Public Class DataManager
 
         Dim instream As New IO.StreamReader(sFullname)
         sContent = instream.ReadToEnd()
-        sContent = Replace(sContent, "'", "''")
+        instream.Close()
 
         command.Connection = m_conPhinms
         command.CommandText = "select recordid, localfilename, service, payloadtextcontent from " & queue
@@ -1907,7 +1910,7 @@ Public Class DataManager
         command.CommandText = "insert into userrole (userid, role) values (?, " & Role & ")"
         command.Parameters.AddWithValue("@userid", If(UserID, ""))
         command.Connection = m_con
-        command.ExecuteReader()
+        command.ExecuteNonQuery()
         command.Dispose()
     End Sub
 
@@ -2057,16 +2060,16 @@ Public Class DataManager
         command.CommandText = "delete from obxcombinedtexts where pathid not in (select pathid from obr)"
         command.ExecuteNonQuery()
 
-        command.CommandText = "delete from hl7messages where msgid in (select msgid from importlog where importid = " & BatchID & ")"
+        command.CommandText = "delete from errorslog where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
         command.ExecuteNonQuery()
 
-        command.CommandText = "delete from errorslog where msgid in (select msgid from importlog where importid = " & BatchID & ")"
+        command.CommandText = "delete from useractionlog where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
         command.ExecuteNonQuery()
 
-        command.CommandText = "delete from useractionlog where msgid in (select msgid from importlog where importid = " & BatchID & ")"
+        command.CommandText = "delete from abstract where msgid in (select msgid from hl7messages where importid = " & BatchID & ")"
         command.ExecuteNonQuery()
 
-        command.CommandText = "delete from abstract where msgid in (select msgid from importlog where importid = " & BatchID & ")"
+        command.CommandText = "delete from hl7messages where importid = " & BatchID
         command.ExecuteNonQuery()
     End Sub
 
