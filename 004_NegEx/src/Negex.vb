@@ -326,7 +326,7 @@ Public Class NegEx
                 ' The left operand is read before IndexSearchString runs. That function overwrites
                 ' strIndexedSearchString, but the earlier sentences are still kept and this
                 ' sentence is appended to them.
-                strIndexedSearchString = strIndexedSearchString & IndexSearchString(NormalizedText, ReportType)
+                strIndexedSearchString = strIndexedSearchString & IndexSearchString(NormalizedText, ParseType)
                 Dim ArrTemp As Object = Split(ResultsAfterPreneg, Chr(4))
                 Dim arrresults As Object = Split(ResultsAfterPreneg, Chr(6))
 
@@ -619,7 +619,7 @@ NextMatch:
 
         MarkedText = TextString
 
-        Return MaxCode
+        Return CInt(Val(MaxCode))
     End Function
 
     Public Function MarkNegationPhraseForSites(ByVal Line As String) As String
@@ -859,7 +859,7 @@ nextloop:
                 Return True
             End If
             If i < test.Length Then
-                If ((test.Substring(i + 1, 5) = "http:") Or (test.Substring(i + 1, 4) = "www.")) Then
+                If (test.Substring(i + 1).StartsWith("http:", StringComparison.Ordinal) Or test.Substring(i + 1).StartsWith("www.", StringComparison.Ordinal)) Then
                     Return True
                 Else
                     Return False
@@ -874,9 +874,9 @@ nextloop:
     Public Function IsWordDelimiter(ByVal ch As String) As Boolean
         Dim Delimiter As String = ".;-:,()""[]{}#@*&%'<>\/?! " & Chr(10) & Chr(13) & Chr(9)
 
-        ' Any character with code above 128 counts as a delimiter, as do the listed punctuation,
-        ' space, tab, LF and CR; everything else gives False.
-        If Strings.Asc(ch) > 128 Then
+        ' Any character with code above 128 counts as a delimiter, as do an empty or missing
+        ' character, the listed punctuation, space, tab, LF and CR; everything else gives False.
+        If String.IsNullOrEmpty(ch) OrElse Strings.Asc(ch) > 128 Then
             Return True
         End If
 
@@ -1231,6 +1231,7 @@ nextloop:
         Text = " " & Text
 
         If SiteText <> "" Then
+            SiteText = " " & SiteText
             'Site section exist. for every section positive histology find, look for matching site combo
             For Each row In dtNonreportableHistologies.rows
                 histoSearchTerm = row("histology")
