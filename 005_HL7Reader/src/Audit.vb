@@ -38,7 +38,7 @@ Public Class Audit
     Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
         Dim dt As DataTable, ds As DataView
 
-        If lstUsers.SelectedItem.value = "" Then
+        If lstUsers.SelectedItem Is Nothing OrElse lstUsers.SelectedItem.value = "" Then
             dt = DataService.Getaudit(dtFrom.Text, dtTo.Text)
         Else
             dt = DataService.Getaudit(dtFrom.Text, dtTo.Text, lstUsers.SelectedItem.value)
