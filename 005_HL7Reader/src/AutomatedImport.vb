@@ -27,7 +27,7 @@ Public Class AutomatedImport
                 Me.Timer1.Enabled = True
             Else
                 ReadFile(blnPoll)
-                Me.Timer1.Enabled = True
+                If Not Me.IsDisposed Then Me.Timer1.Enabled = True
             End If
         Catch ex As Exception
             ' After any error polling stays stopped until the form is reopened.
@@ -56,9 +56,9 @@ Public Class AutomatedImport
             'Store the file in the archive folder
             Me.m_strFile = PathInFolder(configoption.GetOption("archivefolder"), m_strFile)
             Try
-                Dim s As New IO.StreamWriter(Me.m_strFile)
-                s.Write(sblobatt)
-                s.Close()
+                Using s As New IO.StreamWriter(Me.m_strFile)
+                    s.Write(sblobatt)
+                End Using
             Catch ioexcep As Exception
                 ' The failure is written to the queue item before it is rethrown to Import.
                 globals.DataService.SetPHINMSApplicationStatus(lngRecordID, configoption.GetOption("queuename"), Now() & "| Error archiving to: " & Me.m_strFile)
@@ -120,8 +120,9 @@ Public Class AutomatedImport
 
                 If StartProcess(blnPoll) = False Then
                     MsgBox("Error processing " & Myreader("payloadname"), MsgBoxStyle.Critical, "eMaRC Plus")
-                    ' The row keeps a null status, so the same item is selected again on a later
-                    ' poll.
+                    globals.DataService.SetPHINMSApplicationStatus(lngRecordID, configoption.GetOption("queuename"), Now() & "| Error importing file to eMaRC Plus: " & Me.m_strFile)
+                    ' The row gets an error status, so the same item is not selected again on a
+                    ' later poll.
                     Return False
                 Else
                     'Set the Phinms application status to Processed.
