@@ -155,8 +155,8 @@ Public Class Batches
         ' Clearing the flag after loading keeps each repaint from querying and rebuilding the list
         ' again.
         If g_blnReloadBatch Then
-            LoadBatches()
             g_blnReloadBatch = False
+            LoadBatches()
         End If
     End Sub
 
@@ -295,6 +295,8 @@ Public Class Batches
                         typ = "HL7 ORU^1"
                     Case 2
                         typ = "Pipe-delimited"
+                    Case Else
+                        typ = ""
                 End Select
                 item.SubItems.Add(typ)
 
@@ -305,16 +307,16 @@ Public Class Batches
             lbltotal.Text = "#REPORTS" & vbCrLf & total
             ' Each summary label is placed by adding lstBatches.Left to the widths of the columns
             ' before it. With the widths set above, lbltotal.Left = 8 + 60 + 100 + 150 + 130 + 80
-            ' = 528. Changing any column width or the column order moves these labels.
-            lbltotal.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(4).Width
+            ' + 60 = 588. Changing any column width or the column order moves these labels.
+            lbltotal.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(4).Width + lstBatches.Columns(5).Width
 
-            lblReview.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width
+            lblReview.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(4).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width
 
-            lblConsult.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width + lstBatches.Columns(7).Width
+            lblConsult.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(4).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width + lstBatches.Columns(7).Width
 
-            lblComplete.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width + lstBatches.Columns(7).Width + lstBatches.Columns(8).Width
+            lblComplete.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(4).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width + lstBatches.Columns(7).Width + lstBatches.Columns(8).Width
 
-            lblNonreportable.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width + lstBatches.Columns(7).Width + lstBatches.Columns(8).Width + lstBatches.Columns(9).Width
+            lblNonreportable.Left = lstBatches.Left + lstBatches.Columns(0).Width + lstBatches.Columns(1).Width + lstBatches.Columns(2).Width + lstBatches.Columns(3).Width + lstBatches.Columns(4).Width + lstBatches.Columns(5).Width + lstBatches.Columns(6).Width + lstBatches.Columns(7).Width + lstBatches.Columns(8).Width + lstBatches.Columns(9).Width + lstBatches.Columns(10).Width
             lblNonreportable.Text = "#NON-REPORTABLE" & vbCrLf & nonreportable
             lblReview.Text = "#REVIEW" & vbCrLf & review
             lblConsult.Text = "#CONSULT" & vbCrLf & consult
