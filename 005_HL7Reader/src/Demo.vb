@@ -51,7 +51,7 @@ Public Class Demo
 
         ' This compares the last four characters case-sensitively, so a ".XML" name takes the
         ' batch-file path.
-        If Mid(txtFile.Text, Len(txtFile.Text) - 3) = ".xml" Then
+        If Microsoft.VisualBasic.Right(txtFile.Text, 4) = ".xml" Then
 
             objHL7Parser = New HL7Parser(g_OptionalColumn, g_maptable)
             objHL7Parser.LoadXML(txtFile.Text)
@@ -62,6 +62,7 @@ Public Class Demo
 
             Dim sr1 As StreamReader = New StreamReader(txtFile.Text, True)
             Dim str As String = sr1.ReadToEnd
+            sr1.Close()
             ' Split drops the "MSH|" delimiter, and element 0 holds whatever precedes the first
             ' MSH. For example, "FHS|..BHS|..MSH|a..MSH|b.." gives {"FHS|..BHS|..", "a..", "b.."}.
             MessageList = Split(str, "MSH|")
@@ -344,6 +345,7 @@ L0:
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
+                Err.Clear()
 
             End If
 
@@ -351,6 +353,7 @@ L0:
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
+                Err.Clear()
 
             End If
 
@@ -359,6 +362,7 @@ L0:
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
+                Err.Clear()
 
             End If
 
@@ -366,6 +370,7 @@ L0:
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
+                Err.Clear()
 
             End If
 
@@ -373,6 +378,7 @@ L0:
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
+                Err.Clear()
 
             End If
 
@@ -401,9 +407,9 @@ L0:
                         strSupplementReports = strSupplementReports & objHL7Parser.GetDataElementValue("OBX.5", iPathReport, i + 1, 1, "", "")
                 End Select
 
-            ElseIf strObservation = "LN" Then ' OBX:3:1 = LONIC code then the value of OBX.5 is Observation Value
+            ElseIf strObservation = "LN" Then ' OBX:3:4 = LONIC code then the value of OBX.5 is Observation Value
 
-                Select Case strMegaSubdivisionUnits
+                Select Case strIdentifier
                     Case "22637-3"
                         strFinalDiagnosis = strFinalDiagnosis & objHL7Parser.GetDataElementValue("OBX.5", iPathReport, i + 1, 1, "", "")
                     Case "33746-9"
@@ -433,6 +439,7 @@ L0:
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
+                Err.Clear()
 
             End If
 
