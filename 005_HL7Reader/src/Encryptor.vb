@@ -55,7 +55,7 @@ Public Class Encryptor
         Dim objAlg As System.Security.Cryptography.RijndaelManaged = _
             New System.Security.Cryptography.RijndaelManaged()
         Dim outStream As System.IO.MemoryStream
-        Dim encStream As System.Security.Cryptography.CryptoStream
+        Dim encStream As System.Security.Cryptography.CryptoStream = Nothing
         Dim origBytes() As Byte
         Decrypt = String.Empty
 
@@ -81,11 +81,14 @@ Public Class Encryptor
             encStream = _
                 New System.Security.Cryptography.CryptoStream(outStream, objAlg.CreateDecryptor(secretKey, sourcearr), System.Security.Cryptography.CryptoStreamMode.Read)
             encStream.Read(origBytes, 0, origBytes.Length)
-            encStream.FlushFinalBlock()
+            If encStream.CanWrite Then encStream.FlushFinalBlock()
             outStream.Close()
             encStream.Close()
         Catch
-
+            Throw
+        Finally
+            outStream.Close()
+            If encStream IsNot Nothing Then encStream.Close()
         End Try
         Return Me.StripNullCharacters( _
                     System.Text.Encoding.ASCII.GetString(origBytes))
@@ -99,7 +102,7 @@ Public Class Encryptor
         intReplaceMarker = 1
         strStringWithoutNulls = vstrStringWithNulls
         Do While intReplaceMarker > 0
-            intReplaceMarker = InStr(intReplaceMarker, vstrStringWithNulls, ChrW(0))
+            intReplaceMarker = InStr(intReplaceMarker, strStringWithoutNulls, ChrW(0))
             If intReplaceMarker > 0 Then
                 strStringWithoutNulls = Left(strStringWithoutNulls, intReplaceMarker - 1) & _
                     Right(strStringWithoutNulls, Len(strStringWithoutNulls) - intReplaceMarker)
