@@ -1,5 +1,6 @@
 Public Class ErrorsLog
     Friend msgid As Integer
+    Private printRow As Integer = 0
 
     Private Sub ErrorsLog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim dsLog As DataSet = globals.DataService.GetErrorLog(msgid)
@@ -77,7 +78,14 @@ Public Class ErrorsLog
 
         y_offset = y_offset + 20
 
-        For y = 0 To rows - 1
+        For y = printRow To rows - 1
+            If y > printRow AndAlso y_offset + 40 > e.MarginBounds.Bottom Then
+                printRow = y
+                e.HasMorePages = True
+                printFont.Dispose()
+                headerFont.Dispose()
+                Exit Sub
+            End If
             x_offset = 20
             For x = 0 To columns - 1
 
@@ -127,7 +135,14 @@ Public Class ErrorsLog
 
         e.Graphics.DrawLine(Pens.Black, 20, y_offset, 1000, y_offset)
 
+        printRow = 0
         e.HasMorePages = False
+        printFont.Dispose()
+        headerFont.Dispose()
+    End Sub
+
+    Private Sub PrintDocument1_BeginPrint(ByVal sender As System.Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles PrintDocument1.BeginPrint
+        printRow = 0
     End Sub
 
     Private Sub PrintDocument1_QueryPageSettings(ByVal sender As System.Object, ByVal e As System.Drawing.Printing.QueryPageSettingsEventArgs) Handles PrintDocument1.QueryPageSettings
