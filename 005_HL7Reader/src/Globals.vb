@@ -362,6 +362,7 @@ Module globals
             ' Measuring at 150 px, the label width, gives the wrapped height, so long descriptions
             ' get taller labels and the next row starts below them.
             Dim tabSize As SizeF = gfxDC.MeasureString(rowFields("Description"), lblCaption.Font, 150)
+            gfxDC.Dispose()
             lblCaption.Text = rowFields("Description")
             lblCaption.Left = xPos
             lblCaption.Height = tabSize.Height
@@ -721,8 +722,8 @@ Module globals
 
 #Region "Functions for loading data into the abstract form"
     ''' <summary>
-    ''' The empty Tag marks the page as new, so the next SaveAbstracts inserts a new abstract. Only
-    ''' controls that are direct children of the page are cleared.
+    ''' The empty Tag marks the page as new, so the next SaveAbstracts inserts a new abstract.
+    ''' Controls nested in the page, such as those on its field panel, are cleared too.
     ''' </summary>
     Friend Sub ClearAbstract(ByVal page As TabPage)
         Dim rowFields As DataRow
@@ -733,8 +734,8 @@ Module globals
         page.Tag = ""
         For Each rowFields In dict.Rows
             naaccr_item_no = rowFields("NAACCR_Item_No")
-            If page.Controls.Find(naaccr_item_no, False).Length > 0 Then
-                control = page.Controls.Find(naaccr_item_no, False)(0)
+            If page.Controls.Find(naaccr_item_no, True).Length > 0 Then
+                control = page.Controls.Find(naaccr_item_no, True)(0)
                 If Not control Is Nothing Then control.Text = ""
             End If
 
@@ -1326,7 +1327,9 @@ Module globals
             DataService.upgradedb() 'upgrades databases
             DataService.statusfixes() 'updates the logic on abstract statuses
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "eMaRC Plus")
             Application.Exit()
+            End
         End Try
     End Sub
 #End Region
@@ -1456,6 +1459,7 @@ Module globals
 
 
         End If
+        If section Is Nothing Then section = Texts
         'assign autocodes to appropriate text sections with reportable terms
         'the sections are assigned the corresponding codes in the order they are received in
         'this is so that abstractor can choose which histology should be assigned to which
@@ -1883,7 +1887,7 @@ Module globals
         site = ""
         text = textsection(7) 'PathSupplReports
         indexofstartdelimiter = 0
-        indexoftextstart = 1
+        indexoftextstart = 0
 
         While indexofstartdelimiter >= 0 And indexoftextstart < Len(text)
             indexofstartdelimiter = text.IndexOf(startdelimiter, indexoftextstart)
@@ -1922,7 +1926,7 @@ Module globals
         site = ""
         text = textsection(6) 'PATHCOMMENTSECTION
         indexofstartdelimiter = 0
-        indexoftextstart = 1
+        indexoftextstart = 0
 
         While indexofstartdelimiter >= 0 And indexoftextstart < Len(text)
             indexofstartdelimiter = text.IndexOf(startdelimiter, indexoftextstart)
@@ -1954,7 +1958,7 @@ Module globals
         site = ""
         text = textsection(0) 'PATHFINALDIAGNOSIS
         indexofstartdelimiter = 0
-        indexoftextstart = 1
+        indexoftextstart = 0
 
         While indexofstartdelimiter >= 0 And indexoftextstart < Len(text)
             indexofstartdelimiter = text.IndexOf(startdelimiter, indexoftextstart)
@@ -1988,7 +1992,7 @@ Module globals
         site = ""
         text = textsection(7) 'PathSupplReports
         indexofstartdelimiter = 0
-        indexoftextstart = 1
+        indexoftextstart = 0
 
         While indexofstartdelimiter >= 0 And indexoftextstart < Len(text)
             indexofstartdelimiter = text.IndexOf(startdelimiter, indexoftextstart)
@@ -2021,7 +2025,7 @@ Module globals
         site = ""
         text = textsection(0) 'PATHFINALDIAGNOSIS
         indexofstartdelimiter = 0
-        indexoftextstart = 1
+        indexoftextstart = 0
 
         While indexofstartdelimiter >= 0 And indexoftextstart < Len(text)
             indexofstartdelimiter = text.IndexOf(startdelimiter, indexoftextstart)
@@ -2051,7 +2055,7 @@ Module globals
         site = ""
         text = textsection(1) 'PATHTEXTDIAGNOSIS
         indexofstartdelimiter = 0
-        indexoftextstart = 1
+        indexoftextstart = 0
 
         While indexofstartdelimiter >= 0 And indexoftextstart < Len(text)
             indexofstartdelimiter = text.IndexOf(startdelimiter, indexoftextstart)
@@ -2081,7 +2085,7 @@ Module globals
         site = ""
         text = textsection(6) 'PATHCOMMENTSECTION
         indexofstartdelimiter = 0
-        indexoftextstart = 1
+        indexoftextstart = 0
 
         While indexofstartdelimiter >= 0 And indexoftextstart < Len(text)
             indexofstartdelimiter = text.IndexOf(startdelimiter, indexoftextstart)
