@@ -55,9 +55,9 @@ Public Class HL7Message
             If (goback = 1 And start = 0) Then
                 start = fieldPos + 1
                 tmpStart = InStr(start, rtfHL7.Text, "|", CompareMethod.Text)
-                ' If no pipe follows anywhere in the text, the label is left unchanged.
+                ' If no pipe follows anywhere in the text, the field runs to the end of the text.
                 If (tmpStart = 0) Then
-                    Exit Sub
+                    tmpStart = Len(rtfHL7.Text) + 1
                 End If
                 fieldName = Mid(rtfHL7.Text, start, tmpStart - start)
             End If
@@ -137,9 +137,10 @@ Public Class HL7Message
     Private Sub ShowPipePos()
         ' Check for | to show pipe sequence
         Dim getpipe As String, arr
-        ' Pipes are counted across line breaks. With "a|b" before the caret the split gives two
+        ' Pipes are counted from the start of the caret's line. With "a|b" before the caret the split gives two
         ' pieces, so field 2.
         getpipe = rtfHL7.Text.Substring(0, rtfHL7.SelectionStart)
+        getpipe = getpipe.Substring(getpipe.LastIndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf}) + 1)
         arr = getpipe.Split("|")
         lblField.Text = "Field: " & UBound(arr) + 1 & " NAACCR Name: " & DataService.GetNAACCRNameByPipeSeq(UBound(arr) + 1)
     End Sub
