@@ -348,15 +348,27 @@ Public Class HL7Parser
         ' is given. ORC, OBR and OBX default to GROUP1.
         If GroupName <> "" Then
             xmlNodeList = objXmlDocument.SelectNodes("hl7message/segments/" & GroupName)
+            If xmlNodeList.Count < GroupRepeat Then
+                Return SegmentNotFound(strItemSpecifier, GroupRepeat, SegmentRepeat)
+            End If
             xmlNodeList = xmlNodeList(GroupRepeat - 1).SelectNodes(segment)
+            If xmlNodeList.Count < SegmentRepeat Then
+                Return SegmentNotFound(strItemSpecifier, GroupRepeat, SegmentRepeat)
+            End If
             xmlNodeList = xmlNodeList(SegmentRepeat - 1).SelectNodes("field")
         ElseIf segment = "ORC" Or segment = "OBX" Or segment = "OBR" Then
             xmlNodeList = objXmlDocument.SelectNodes("hl7message/segments/" & "GROUP1")
+            If xmlNodeList.Count < GroupRepeat Then
+                Return SegmentNotFound(strItemSpecifier, GroupRepeat, SegmentRepeat)
+            End If
             xmlNodeList = xmlNodeList(GroupRepeat - 1).SelectNodes(segment)
+            If xmlNodeList.Count < SegmentRepeat Then
+                Return SegmentNotFound(strItemSpecifier, GroupRepeat, SegmentRepeat)
+            End If
             xmlNodeList = xmlNodeList(SegmentRepeat - 1).SelectNodes("field")
         Else
             xmlNodeList = objXmlDocument.SelectNodes("hl7message/segments/" & segment)
-            If xmlNodeList.Count = 0 Then
+            If xmlNodeList.Count = 0 Or xmlNodeList.Count < SegmentRepeat Then
                 ItemValueErr = "Requested segment does not exist. Parameters passed: ItemSpecifier = " & strItemSpecifier & ", GroupRepeat = " & CStr(GroupRepeat) & ", SegmentRepeat = " & CStr(SegmentRepeat)
                 Return ""
             End If
@@ -379,7 +391,7 @@ Public Class HL7Parser
         End If
         s = Split(strValue, "~")
         ' FieldSelection has the form "SPEC=value". The first repetition whose SPEC item equals
-        ' value is chosen. The inner lookup always uses group and segment repeat 1 and resets
+        ' value is chosen. The inner lookup uses the same group and segment occurrence and resets
         ' ItemValueErr.
         If FieldSelection = "" Then
             FieldRepeat = FieldRepeat - 1
@@ -389,7 +401,7 @@ Public Class HL7Parser
             FieldRepeat = -1
             Dim index As Integer
             For index = 0 To UBound(s)
-                If GetDataElementValue(Split(FieldSelection, "=")(0), 1, 1, index + 1, "", "") = strFieldValue Then
+                If GetDataElementValue(Split(FieldSelection, "=")(0), GroupRepeat, SegmentRepeat, index + 1, "", GroupName) = strFieldValue Then
                     FieldRepeat = index
                     Exit For
                 End If
@@ -425,6 +437,11 @@ Public Class HL7Parser
         End If
 
         Return strValue
+    End Function
+
+    Private Function SegmentNotFound(ByVal strItemSpecifier As String, ByVal GroupRepeat As Integer, ByVal SegmentRepeat As Integer) As String
+        ItemValueErr = "Requested segment does not exist. Parameters passed: ItemSpecifier = " & strItemSpecifier & ", GroupRepeat = " & CStr(GroupRepeat) & ", SegmentRepeat = " & CStr(SegmentRepeat)
+        Return ""
     End Function
 
     Public Function GetDataElementAttributes(ByVal strItemSpecifier As String, Optional ByVal blnShowFullPath As Boolean = False) As DataTable
@@ -501,8 +518,11 @@ Public Class HL7Parser
     Public Sub WriteXML(ByVal FileNameAndPath As String)
         Dim objXmlTextWriter As XmlTextWriter
         objXmlTextWriter = New XmlTextWriter(FileNameAndPath, System.Text.Encoding.Unicode)
-        objXmlDocument.WriteContentTo(objXmlTextWriter)
-        objXmlTextWriter.Close()
+        Try
+            objXmlDocument.WriteContentTo(objXmlTextWriter)
+        Finally
+            objXmlTextWriter.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -615,7 +635,7 @@ Public Class HL7Parser
             Else
                 dr.Item("Print") = False
             End If
-            dr.Item("FieldSelection") = IIf(IsDBNull(dr.Item("FieldSelection")), "", dr.Item("FieldSelection"))
+            dr.Item("FieldSelection") = IIf(IsDBNull(drMap.Item("FieldSelection")), "", drMap.Item("FieldSelection"))
             mapTable.Rows.Add(dr)
         Next
 
@@ -625,7 +645,7 @@ Public Class HL7Parser
     ''' <summary>
     ''' Fills each mapping row from the first group and segment occurrence. On Error Resume Next
     ''' keeps the loop going past a failing row, and the row's Error column receives
-    ''' Err.Description.
+    ''' Err.Description, or ItemValueErr when nothing was raised.
     ''' </summary>
     Public Function GetDataTable() As DataTable
         Dim mapTable As DataTable
@@ -633,7 +653,8 @@ Public Class HL7Parser
         Dim piValue As String
         On Error Resume Next
         Dim i As Integer
-        For i = 0 To mapTable.Rows.Count
+        For i = 0 To mapTable.Rows.Count - 1
+            Err.Clear()
             mapTable.Rows(i).Item("Value") = GetDataElementValue(mapTable.Rows(i).Item("HL7Element"), 1, 1, mapTable.Rows(i).Item("seq"))
             piValue = IIf(IsDBNull(mapTable.Rows(i).Item("Value")), "", mapTable.Rows(i).Item("Value"))
             ' A row is invalid only when its optionality is "R" and the value is empty. An element
@@ -643,7 +664,7 @@ Public Class HL7Parser
             Else
                 mapTable.Rows(i).Item("IsDataValid") = 1
             End If
-            mapTable.Rows(i).Item("Error") = Err.Description
+            mapTable.Rows(i).Item("Error") = IIf(Err.Number <> 0, Err.Description, ItemValueErr)
         Next
         Return mapTable
     End Function
@@ -658,7 +679,8 @@ Public Class HL7Parser
         Dim piValue As String
         On Error Resume Next
         Dim i As Integer
-        For i = 0 To mapTable.Rows.Count
+        For i = 0 To mapTable.Rows.Count - 1
+            Err.Clear()
             mapTable.Rows(i).Item("Value") = GetDataElementValue(mapTable.Rows(i).Item("HL7Element"), 1, SegmentRepeat, mapTable.Rows(i).Item("seq"))
             piValue = IIf(IsDBNull(mapTable.Rows(i).Item("Value")), "", mapTable.Rows(i).Item("Value"))
             If mapTable.Rows(i).Item("NAACCROptionality") = "R" And piValue = "" Then
@@ -666,7 +688,7 @@ Public Class HL7Parser
             Else
                 mapTable.Rows(i).Item("IsDataValid") = 1
             End If
-            mapTable.Rows(i).Item("Error") = Err.Description
+            mapTable.Rows(i).Item("Error") = IIf(Err.Number <> 0, Err.Description, ItemValueErr)
         Next
         Return mapTable
     End Function
@@ -761,11 +783,12 @@ Public Class HL7Parser
     ''' </summary>
     Public Function GetDataTable(ByVal Segment As String, Optional ByVal GroupRepeat As Integer = 1, Optional ByVal SegmentRepeat As Integer = 1) As DataTable
         Dim mapTable As DataTable
-        mapTable = GetMapTable()
+        mapTable = GetMapTable(Segment)
         Dim piValue As String
         On Error Resume Next
         Dim i As Integer
-        For i = 0 To mapTable.Rows.Count
+        For i = 0 To mapTable.Rows.Count - 1
+            Err.Clear()
             mapTable.Rows(i).Item("Value") = GetDataElementValue(mapTable.Rows(i).Item("HL7Element"), GroupRepeat, SegmentRepeat, mapTable.Rows(i).Item("seq"))
             piValue = IIf(IsDBNull(mapTable.Rows(i).Item("Value")), "", mapTable.Rows(i).Item("Value"))
             If mapTable.Rows(i).Item("NAACCROptionality") = "R" And piValue = "" Then
@@ -773,7 +796,7 @@ Public Class HL7Parser
             Else
                 mapTable.Rows(i).Item("IsDataValid") = 1
             End If
-            mapTable.Rows(i).Item("Error") = Err.Description
+            mapTable.Rows(i).Item("Error") = IIf(Err.Number <> 0, Err.Description, ItemValueErr)
         Next
         Return mapTable
     End Function
