@@ -1,10 +1,12 @@
 Public Class HistologyLookup
 
   Private Sub HistologyLookup_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-    ' Closing only hides the form, so the same instance and its last search results are reused on
+    ' Closing by the user only hides the form, so the same instance and its last search results are reused on
     ' the next open.
-    e.Cancel = True
-    Me.Hide()
+    If e.CloseReason = CloseReason.UserClosing Then
+      e.Cancel = True
+      Me.Hide()
+    End If
   End Sub
 
   Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
