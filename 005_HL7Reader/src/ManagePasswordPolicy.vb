@@ -20,8 +20,16 @@ Public Class ManagePasswordPolicy
             PWDPolicy.ValidationDescription = txtValidationDescription.Text
             ' Both day and history boxes must hold whole numbers. CInt throws on empty or
             ' non-numeric text and rounds halves to even, so "2.5" is saved as 2.
-            PWDPolicy.PasswordChangeDays = CInt(txtPWDChangeDays.Text)
-            PWDPolicy.PasswordHistory = CInt(txtPWDHistory.Text)
+            Try
+                PWDPolicy.PasswordChangeDays = CInt(txtPWDChangeDays.Text)
+                PWDPolicy.PasswordHistory = CInt(txtPWDHistory.Text)
+            Catch ex As InvalidCastException
+                MsgBox("Password change days and password history boxes must hold whole numbers.")
+                Exit Sub
+            Catch ex As OverflowException
+                MsgBox("Password change days and password history boxes must hold whole numbers.")
+                Exit Sub
+            End Try
             DataService.updatepasswordpolicy(PWDPolicy)
             Me.Dispose()
         End If
