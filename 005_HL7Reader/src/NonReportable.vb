@@ -54,7 +54,7 @@ Public Class NonReportable
             wb.lstMessages.SelectedItems(0).SubItems(9).Text = 3 & "-" & "Non-reportable"
         End If
         ' Only the typed reason is saved, since a list choice came from the stored reasons.
-        If chkAddtolist.Checked = True And txtOtherReason.Text <> "" Then
+        If chkAddtolist.Checked = True And txtOtherReason.Text <> "" And cmbNonReportableReasons.Text = "" Then
             cmbNonReportableReasons.Items.Add(txtOtherReason.Text)
             cmbNonReportableReasons.Text = txtOtherReason.Text
             DataService.addnonreportablereason(cmbNonReportableReasons.Text, MSGID)
