@@ -213,7 +213,11 @@ Public Class PHINMSQueueStatus
             'Check to make sure that a file is selected with in list view.
             If Me.ListView1.SelectedItems.Count > 0 Then
                 Dim recId As Integer = CInt(Me.ListView1.SelectedItems.Item(0).SubItems(0).Text)
-                ExportFile(recId, completename)
+                Try
+                    ExportFile(recId, completename)
+                Catch ex As Exception
+                    ' ExportFile has already shown the message.
+                End Try
             End If
 
         End If
