@@ -32,10 +32,10 @@ Public Class PostnegationTermsTable
 
 	Private Sub dgTerms_RowEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgTerms.RowEnter
 		With DirectCast(sender, DataGridView)
-			If .SelectedRows.Count > 0 Then
+			If e.RowIndex >= 0 Then
 				' Selecting a row copies its term into the text box, which is then the input to
 				' Delete and Update. Column 1 holds the term.
-				txtSearch.Text = .SelectedRows(0).Cells(1).Value
+				txtSearch.Text = .Rows(e.RowIndex).Cells(1).Value
 			End If
 		End With
 	End Sub
