@@ -77,10 +77,10 @@ Public Class PrenegationTermsTable
     Private Sub dgTerms_RowEnter(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgTerms.RowEnter
         Dim dg As DataGridView = sender
 
-        If dg.SelectedRows.Count > 0 Then
+        If e.RowIndex >= 0 Then
             ' Copying the selected term into the box lets Update and Delete act on it without
             ' retyping.
-            txtSearch.Text = dg.SelectedRows(0).Cells(1).Value
+            txtSearch.Text = dg.Rows(e.RowIndex).Cells(1).Value
         End If
     End Sub
 
