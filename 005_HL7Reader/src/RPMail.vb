@@ -79,13 +79,12 @@ Public Class RPMail
             Exit Function
         End If
         Try
-            Dim smtpClient As New SmtpClient(m_server)
-            Dim msgMail As New MailMessage
-            Dim addresses = m_receivers.Split(";"c)
+            Using smtpClient As New SmtpClient(m_server), msgMail As New MailMessage
             If m_receivers = "" Then
                 MsgBox("No receivers found in the mail.")
                 Exit Function
             End If
+            Dim addresses = m_receivers.Split(";"c)
             ' for each receiver add it to the message.
             For Each address As String In addresses
                 ' Empty parts from a doubled or trailing ';' are skipped, so "x;;y;" yields two
@@ -114,10 +113,12 @@ Public Class RPMail
             End If
             msgMail.Body = m_body
             smtpClient.Send(msgMail)
+            End Using
         Catch ex As Exception
             ' Errors from parsing addresses or from the SMTP send are shown to the user instead of
             ' being thrown.
             MsgBox(ex.Message)
+            Return False
         End Try
         Return True
     End Function
