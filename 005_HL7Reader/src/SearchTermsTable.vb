@@ -23,8 +23,8 @@ Public Class SearchTermsTable
         If dg.SelectedRows.Count > 0 Then
             ' Column 0 holds the term's number and column 1 its text. This relies on the column
             ' order of the data source.
-            txtSearch.Text = dg.SelectedRows(0).Cells(1).Value
-            m_termid = dg.SelectedRows(0).Cells(0).Value
+            txtSearch.Text = dg.Rows(e.RowIndex).Cells(1).Value
+            m_termid = dg.Rows(e.RowIndex).Cells(0).Value
             If Not Owner Is Nothing Then
                 If Owner.Name = "GlobalSearch" Then
                     Dim f As Form = Owner
