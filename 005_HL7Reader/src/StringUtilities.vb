@@ -66,7 +66,7 @@ Module StringUtilities
             End If
         End If
 
-        bInQuotes = SkipQuotes
+        bInQuotes = False
 
         lLastChar = (sString.Length) - 1
         For lIndex = 0 To lLastChar
