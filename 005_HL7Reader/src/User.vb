@@ -101,6 +101,9 @@ Public Class User
 
         ' Clear the previous user's checkboxes first, or their roles would stay visible under the
         ' new selection.
+        For i As Integer = pnlRoles.Controls.Count - 1 To 0 Step -1
+            pnlRoles.Controls(i).Dispose()
+        Next
         pnlRoles.Controls.Clear()
         Refresh()
 
