@@ -192,14 +192,14 @@ Partial Public Class Workbench
                     End Select
                     lstitem.SubItems.Add(strStatus & "-" & strValue)
                     lstitem.SubItems.Add(strStatus)
-                End If
-                strValue = IIf(IsDBNull(drView.Item("siteautocoded")), "0", drView.Item("siteautocoded"))
-                lstitem.SubItems.Add(strValue)
-                strValue = IIf(IsDBNull(drView.Item("histologyautocoded")), "0", drView.Item("histologyautocoded"))
-                lstitem.SubItems.Add(strValue)
+                    strValue = IIf(IsDBNull(drView.Item("siteautocoded")), "0", drView.Item("siteautocoded"))
+                    lstitem.SubItems.Add(strValue)
+                    strValue = IIf(IsDBNull(drView.Item("histologyautocoded")), "0", drView.Item("histologyautocoded"))
+                    lstitem.SubItems.Add(strValue)
 
-                strValue = IIf(IsDBNull(drView.Item("behaviorautocoded")), "0", drView.Item("behaviorautocoded"))
-                lstitem.SubItems.Add(strValue)
+                    strValue = IIf(IsDBNull(drView.Item("behaviorautocoded")), "0", drView.Item("behaviorautocoded"))
+                    lstitem.SubItems.Add(strValue)
+                End If
 
                 ' strValue holds the behavior autocode at this point. Only a value of "Error"
                 ' turns the row red.
@@ -327,12 +327,13 @@ Partial Public Class Workbench
                 Exit Sub
             End If
             If Not DataService.lockmessage(Me.lstMessages.SelectedItems(0).Text, g_UserID) Then
+                DataService.lockmessage(prevmsgid, g_UserID)
                 Exit Sub
             End If
 
             If g_isabstractdirty = True Then
                 If (MsgBox("Do you want to save your changes before moving to next record?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes) Then
-                    SaveAbstracts(CInt(Me.lstMessages.Items.Item(previndex).Text))
+                    SaveAbstracts(prevmsgid)
                 End If
             End If
 
