@@ -163,25 +163,28 @@ Partial Public Class Workbench
                     supplReports = IIf(siteParts(7) = "", filterParts(7), siteParts(7))
                 End If
                 If finalDiag = "" Then
-                    finalDiag = IIf(IsDBNull(row("PATHFINALDIAGNOSIS_HTML")), row("PATHFINALDIAGNOSIS"), row("PATHFINALDIAGNOSIS_HTML"))
+                    finalDiag = Convert.ToString(IIf(IsDBNull(row("PATHFINALDIAGNOSIS_HTML")), row("PATHFINALDIAGNOSIS"), row("PATHFINALDIAGNOSIS_HTML")))
                 End If
                 If textDiag = "" Then
-                    textDiag = IIf(IsDBNull(row("PATHTEXTDIAGNOSIS_HTML")), row("PATHTEXTDIAGNOSIS"), row("PATHTEXTDIAGNOSIS_HTML"))
+                    textDiag = Convert.ToString(IIf(IsDBNull(row("PATHTEXTDIAGNOSIS_HTML")), row("PATHTEXTDIAGNOSIS"), row("PATHTEXTDIAGNOSIS_HTML")))
                 End If
                 If clinicalHistory = "" Then
-                    clinicalHistory = IIf(IsDBNull(row("PATHCLINICALHISTORY_HTML")), row("PATHCLINICALHISTORY"), row("PATHCLINICALHISTORY_HTML"))
+                    clinicalHistory = Convert.ToString(IIf(IsDBNull(row("PATHCLINICALHISTORY_HTML")), row("PATHCLINICALHISTORY"), row("PATHCLINICALHISTORY_HTML")))
                 End If
                 If natureOfSpecimen = "" Then
-                    natureOfSpecimen = If(IsDBNull(row("PATHNATUREOFSPECIMEN_HTML")), row("PATHNATUREOFSPECIMEN"), row("PATHNATUREOFSPECIMEN_HTML"))
+                    natureOfSpecimen = Convert.ToString(If(IsDBNull(row("PATHNATUREOFSPECIMEN_HTML")), row("PATHNATUREOFSPECIMEN"), row("PATHNATUREOFSPECIMEN_HTML")))
                 End If
                 If grossPath = "" Then
-                    grossPath = If(IsDBNull(row("PATHGROSSPATHOLOGY_HTML")), row("PATHGROSSPATHOLOGY"), row("PATHGROSSPATHOLOGY_HTML"))
+                    grossPath = Convert.ToString(If(IsDBNull(row("PATHGROSSPATHOLOGY_HTML")), row("PATHGROSSPATHOLOGY"), row("PATHGROSSPATHOLOGY_HTML")))
+                End If
+                If microPath = "" Then
+                    microPath = Convert.ToString(IIf(IsDBNull(row("PATHMICROPATHOLOGY_HTML")), row("PATHMICROPATHOLOGY"), row("PATHMICROPATHOLOGY_HTML")))
                 End If
                 If commentSection = "" Then
-                    commentSection = IIf(IsDBNull(row("PATHCOMMENTSECTION_HTML")), row("PATHCOMMENTSECTION"), row("PATHCOMMENTSECTION_HTML"))
+                    commentSection = Convert.ToString(IIf(IsDBNull(row("PATHCOMMENTSECTION_HTML")), row("PATHCOMMENTSECTION"), row("PATHCOMMENTSECTION_HTML")))
                 End If
                 If supplReports = "" Then
-                    supplReports = IIf(IsDBNull(row("PATHSUPPLREPORTS_HTML")), row("PATHSUPPLREPORTS"), row("PATHSUPPLREPORTS_HTML"))
+                    supplReports = Convert.ToString(IIf(IsDBNull(row("PATHSUPPLREPORTS_HTML")), row("PATHSUPPLREPORTS"), row("PATHSUPPLREPORTS_HTML")))
                 End If
 
                 If row("SPMID") = 0 Then
@@ -303,16 +306,16 @@ Partial Public Class Workbench
                 If UCase(row("ObservationIdentifier")) = "VERSION" Then
                     sb.Append("<td valign='top' width='150' style=""color:black; font-size:11px; font-family:Arial; Font-weight:bold;")
                     If bgColor = "white" Then
-                        sb.Append("background='silver'"">")
+                        sb.Append("background:silver;"">")
                         bgColor = "silver"
                     Else
-                        sb.Append("background='white'"">")
+                        sb.Append("background:white;"">")
                         bgColor = "white"
                     End If
                     sb.Append(HtmlText(row("ObservationIdentifierText")))
                     sb.Append("</td>")
                     sb.Append("<td valign='top' style=""color:black; font-size:11px; font-family:Arial; Font-weight:bold;")
-                    sb.Append("background='" & bgColor & "'"">")
+                    sb.Append("background:" & bgColor & ";"">")
                     sb.Append(HtmlText(row("ObservationValueCode")))
                     sb.Append("<br/>")
                     sb.Append(HtmlText(row("ObservationValueText")))
@@ -320,26 +323,26 @@ Partial Public Class Workbench
                     If lastIdentifier <> row("ObservationIdentifierText") Then
                         sb.Append("<td valign='top' width='150' style=""color:black; font-size:11px; font-family:Arial;Font-weight:bold;")
                         If bgColor = "white" Then
-                            sb.Append("background='silver'"">")
+                            sb.Append("background:silver;"">")
                             bgColor = "silver"
                         Else
-                            sb.Append("background='white'"">")
+                            sb.Append("background:white;"">")
                             bgColor = "white"
                         End If
                         sb.Append(HtmlText(row("ObservationIdentifierText")))
                         sb.Append("</td>")
                         sb.Append("<td valign='top' style=""color:black; font-size:11px; font-family:Arial;")
-                        sb.Append("background='" & bgColor & "'"">")
+                        sb.Append("background:" & bgColor & ";"">")
                         sb.Append(HtmlText(row("ObservationValueText")))
                         sb.Append("</td>")
                         isContinuation = False
                     Else
                         sb.Append("<td valign='top' width='150' style=""color:black; font-size:11px; font-family:Arial;Font-weight:bold;")
-                        sb.Append("background='" & bgColor & "'"">")
+                        sb.Append("background:" & bgColor & ";"">")
                         sb.Append("")
                         sb.Append("</td>")
                         sb.Append("<td valign='top' style=""color:black; font-size:11px; font-family:Arial;")
-                        sb.Append("background='" & bgColor & "'"">")
+                        sb.Append("background:" & bgColor & ";"">")
                         sb.Append(HtmlText(row("ObservationValueText")))
                         sb.Append("</td>")
                         isContinuation = True
