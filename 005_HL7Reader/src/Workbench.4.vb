@@ -47,7 +47,7 @@ Partial Public Class Workbench
                 'when converting a textstring to HTML.
                 sb.Append("arrMessage[" & icnt - 1 & "] = new Array(2);")
                 sb.Append("arrMessage[" & icnt - 1 & "][0] = " & phistory & ";")
-                sb.Append("arrMessage[" & icnt - 1 & "][1] = '" & a_msg(icnt, 1) & "';")
+                sb.Append("arrMessage[" & icnt - 1 & "][1] = '" & Replace(Replace(a_msg(icnt, 1), "\", "\\"), "'", "\'") & "';")
 
             End If
         Next
@@ -67,9 +67,9 @@ Partial Public Class Workbench
         sb.Append("if (div) {")
         sb.Append("div.innerText='Histology/Behavior: ' + m;")
         sb.Append("div.style.top = parseInt(element.offsetTop) + parseInt(element.parentElement.parentElement.offsetTop) - 20; ")
-        ' Keeps the popup inside the page. With clientWidth 800 and offsetLeft 650, 850 > 800, so
+        ' Keeps the popup inside the page. With clientWidth 800 and offsetLeft 650, 890 > 800, so
         ' left becomes 550 and the 240px div ends at 790.
-        sb.Append("if (parseInt(element.offsetLeft)+ 200  <= parseInt(document.body.clientWidth)) {")
+        sb.Append("if (parseInt(element.offsetLeft)+ 240  <= parseInt(document.body.clientWidth)) {")
         sb.Append("div.style.left = element.offsetLeft;} ")
         sb.Append("else { div.style.left = parseInt(document.body.clientWidth) - 250;} ")
         sb.Append("div.style.visibility='visible';")
@@ -130,7 +130,7 @@ Partial Public Class Workbench
 
     Private Sub btnAbstractFields_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim frmabstract As New SelectAbstractFields
-        frmabstract.Parent = Me
+        frmabstract.Owner = Me
         frmabstract.ShowDialog(Me)
     End Sub
 
