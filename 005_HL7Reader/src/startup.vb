@@ -383,7 +383,9 @@ Public Class startup
     Private Sub btnImportBatch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnImportBatch.Click
         If DataService.isauthorized(g_UserID, globals.Functions.ImportHL7Files) Then
             ImportBatch()
-            Batches.Focus()
+            If frmBatches IsNot Nothing AndAlso Not frmBatches.IsDisposed Then
+                frmBatches.Focus()
+            End If
         Else
             MsgBox("You do not have sufficient privilege to perform this function.", MsgBoxStyle.Information, "eMaRC Plus")
         End If
