@@ -1,9 +1,11 @@
 Public Class PSiteLookup
 
   Private Sub PSiteLookup_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-    ' Closing only hides the form, so LoadPSiteForm's instance is reused on the next open.
-    e.Cancel = True
-    Me.Hide()
+    ' Closing by the user only hides the form, so LoadPSiteForm's instance is reused on the next open.
+    If e.CloseReason = CloseReason.UserClosing Then
+      e.Cancel = True
+      Me.Hide()
+    End If
   End Sub
 
   Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
