@@ -36,7 +36,7 @@ End Class
 ''' NegEx's rules as the import uses them: a negation phrase negates a cancer term within its word
 ''' window only; a message that breaks a saved validation rule is logged, and skipped when the
 ''' error handling says so; a skipped message is stored once, and the next message of the batch is
-''' imported in full.
+''' imported in full; an OBX coded locally goes to the section of its alternate LOINC code.
 ''' </summary>
 Public Class ImportRulesTests
 
@@ -87,6 +87,17 @@ Public Class ImportRulesTests
 
         Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from hl7messages")))
         Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from errorslog where errormessage like 'PID segment missing%'")))
+    End Sub
+
+    <Fact>
+    Public Sub AnOBXCodedLocallyIsPlacedByTheLOINCCodeItCarriesAsItsAlternate()
+        TestDatabase.StartProgram("searchterms=Mark")
+        Dim file As String = Messages(0)
+        IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace("22637-3^Final Diagnosis^LN", "FD^Final Diagnosis^L^22637-3^Final Diagnosis^LN"))
+
+        Assert.True(Process.Import(file, True))
+
+        Assert.Contains("invasive adenocarcinoma", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select pathfinaldiagnosis from obxcombinedtexts")))
     End Sub
 
     <Fact>

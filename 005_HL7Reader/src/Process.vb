@@ -1591,9 +1591,9 @@ L0:
 
                     End Select
                 ElseIf ClinicalHxID = "LN" Then
-                    ' With "LN" in OBX.3.6 the same codes are routed, but a row with an unknown
-                    ' code is dropped.
-                    Select Case FinalDxID
+                    ' With "LN" in OBX.3.6 the alternate code in OBX.3.4 picks the section the same
+                    ' way, but a row with an unknown code is dropped.
+                    Select Case SupplReportsID
                         Case "22637-3"
                             PathFinalDx = PathFinalDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
 
