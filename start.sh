@@ -3,10 +3,10 @@
 # and runs it under Mono (under Xvfb where there is no display). Arguments go to the program.
 set -e
 root="$(cd "$(dirname "$0")" && pwd)"
-dotnet build "$root/005_HL7Reader/src/HL7Reader.vbproj" -nologo -v q
-out="$root/005_HL7Reader/src/bin/Debug/net48"
-[ -f "$out/emarc.db" ] || sqlite3 "$out/emarc.db" < "$root/005_HL7Reader/src/Database/emarc.sql"
-[ -f "$out/phinmsq.db" ] || sqlite3 "$out/phinmsq.db" < "$root/005_HL7Reader/src/Database/phinmsq.sql"
+dotnet build "$root/HL7Reader/src/HL7Reader.vbproj" -nologo -v q
+out="$root/HL7Reader/src/bin/Debug/net48"
+[ -f "$out/emarc.db" ] || sqlite3 "$out/emarc.db" < "$root/HL7Reader/src/Database/emarc.sql"
+[ -f "$out/phinmsq.db" ] || sqlite3 "$out/phinmsq.db" < "$root/HL7Reader/src/Database/phinmsq.sql"
 # The program runs in its folder, which holds the PHINMS queue's folders (archivefolder and
 # filereceivefolderpath in myconfig.cfg name them relative to it); a file argument is made full.
 mkdir -p "$out/archive" "$out/receive"
