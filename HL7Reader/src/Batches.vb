@@ -174,35 +174,35 @@ Public Class Batches
             batches = DataService.GetBatchinfo
             lstBatches.View = View.Details
             'Batch ID
-            Dim contactIdHeader As ColumnHeader = New ColumnHeader
-            contactIdHeader.Text = "BatchID"
-            contactIdHeader.Width = 60
-            lstBatches.Columns.Add(contactIdHeader)
+            Dim batchIdHeader As ColumnHeader = New ColumnHeader
+            batchIdHeader.Text = "BatchID"
+            batchIdHeader.Width = 60
+            lstBatches.Columns.Add(batchIdHeader)
 
-            Dim lastNameHeader As ColumnHeader = New ColumnHeader
-            lastNameHeader.Text = "Filename"
-            lastNameHeader.Width = 100
-            lstBatches.Columns.Add(lastNameHeader)
+            Dim filenameHeader As ColumnHeader = New ColumnHeader
+            filenameHeader.Text = "Filename"
+            filenameHeader.Width = 100
+            lstBatches.Columns.Add(filenameHeader)
 
-            Dim firstNameHeader As ColumnHeader = New ColumnHeader
-            firstNameHeader.Text = "Lab"
-            firstNameHeader.Width = 150
-            lstBatches.Columns.Add(firstNameHeader)
+            Dim labHeader As ColumnHeader = New ColumnHeader
+            labHeader.Text = "Lab"
+            labHeader.Width = 150
+            lstBatches.Columns.Add(labHeader)
 
             Dim dateHeader As ColumnHeader = New ColumnHeader
             dateHeader.Text = "Import Date/Time"
             dateHeader.Width = 130
             lstBatches.Columns.Add(dateHeader)
 
-            Dim lastTypeHeader As ColumnHeader = New ColumnHeader
-            lastTypeHeader.Text = "Status"
-            lastTypeHeader.Width = 80
-            lstBatches.Columns.Add(lastTypeHeader)
+            Dim statusHeader As ColumnHeader = New ColumnHeader
+            statusHeader.Text = "Status"
+            statusHeader.Width = 80
+            lstBatches.Columns.Add(statusHeader)
 
-            Dim lastUser As ColumnHeader = New ColumnHeader
-            lastUser.Text = "User"
-            lastUser.Width = 60
-            lstBatches.Columns.Add(lastUser)
+            Dim userHeader As ColumnHeader = New ColumnHeader
+            userHeader.Text = "User"
+            userHeader.Width = 60
+            lstBatches.Columns.Add(userHeader)
 
             Dim totalheader As ColumnHeader = New ColumnHeader
             totalheader.Text = "# Reports"

@@ -303,10 +303,10 @@ L0:
         Dim iOBXSegmentCount As Integer
         Dim i As Integer
 
-        Dim strIdentifier As String = ""
-        Dim strObservation As String = ""
-        Dim strMegaSubdivision As String = ""
-        Dim strMegaSubdivisionUnits As String = ""
+        Dim strAlternateID As String = ""
+        Dim strAlternateCodingSystem As String = ""
+        Dim strCodingSystem As String = ""
+        Dim strObservationID As String = ""
         Dim strMegaSubdivisionValue As String = ""
         Dim strFinalDiagnosis As String = ""
         Dim strTextDiagnosis As String = ""
@@ -336,12 +336,12 @@ L0:
             ' the variable unchanged. Without the reset, the previous segment's value would be
             ' used.
             sTemp = ""
-            strMegaSubdivisionUnits = ""
-            strIdentifier = ""
-            strMegaSubdivision = ""
-            strObservation = ""
+            strObservationID = ""
+            strAlternateID = ""
+            strCodingSystem = ""
+            strAlternateCodingSystem = ""
 
-            strMegaSubdivision = objHL7Parser.GetDataElementValue("OBX.3.3", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
+            strCodingSystem = objHL7Parser.GetDataElementValue("OBX.3.3", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
@@ -349,7 +349,7 @@ L0:
 
             End If
 
-            strObservation = objHL7Parser.GetDataElementValue("OBX.3.6", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
+            strAlternateCodingSystem = objHL7Parser.GetDataElementValue("OBX.3.6", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
@@ -358,7 +358,7 @@ L0:
             End If
 
 
-            strMegaSubdivisionUnits = objHL7Parser.GetDataElementValue("OBX.3.1", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
+            strObservationID = objHL7Parser.GetDataElementValue("OBX.3.1", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
@@ -366,7 +366,7 @@ L0:
 
             End If
 
-            strIdentifier = objHL7Parser.GetDataElementValue("OBX.3.4", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
+            strAlternateID = objHL7Parser.GetDataElementValue("OBX.3.4", iPathReport, i + 1, 1, "", "")  'the repeat is the OBX line item number
             If Err.Number > 0 Then
 
                 Logger.Write(Err.Description)
@@ -385,10 +385,10 @@ L0:
 
             'logic:if OBX:3:3 or OBX:3:6 value <>Null then OBX.3.x must = LON
             'Finding Identifier and Observation Value
-            If strMegaSubdivision = "LN" Then
+            If strCodingSystem = "LN" Then
 
                 ' Codes not listed here add nothing to any section.
-                Select Case strMegaSubdivisionUnits
+                Select Case strObservationID
                     Case "22637-3"
                         strFinalDiagnosis = strFinalDiagnosis & objHL7Parser.GetDataElementValue("OBX.5", iPathReport, i + 1, 1, "", "")
                     Case "33746-9"
@@ -407,9 +407,9 @@ L0:
                         strSupplementReports = strSupplementReports & objHL7Parser.GetDataElementValue("OBX.5", iPathReport, i + 1, 1, "", "")
                 End Select
 
-            ElseIf strObservation = "LN" Then ' OBX:3:4 = LONIC code then the value of OBX.5 is Observation Value
+            ElseIf strAlternateCodingSystem = "LN" Then ' OBX:3:4 = LONIC code then the value of OBX.5 is Observation Value
 
-                Select Case strIdentifier
+                Select Case strAlternateID
                     Case "22637-3"
                         strFinalDiagnosis = strFinalDiagnosis & objHL7Parser.GetDataElementValue("OBX.5", iPathReport, i + 1, 1, "", "")
                     Case "33746-9"

@@ -1488,13 +1488,13 @@ L0:
     ByRef PathClinicalHx As String, ByRef PathNatureOfSpec As String, ByRef Grosspathology As String, ByRef Micropathology As String, ByRef CommentSection As String, _
     ByRef SupplReports As String, Optional ByVal formatted As Boolean = True)
         Dim imax As Integer, j As Integer, strtemp As String
-        Dim FinalDxID, ClinicalHxID As String
-        Dim MicropathologyID, SupplReportsID As String
+        Dim ObservationID, AlternateCodingSystem As String
+        Dim CodingSystem, AlternateID As String
         Dim iMax1 As Integer, j1 As Integer
-        FinalDxID = ""
-        SupplReportsID = ""
-        MicropathologyID = ""
-        ClinicalHxID = ""
+        ObservationID = ""
+        AlternateID = ""
+        CodingSystem = ""
+        AlternateCodingSystem = ""
 
         Dim dtCombinedText As New DataTable
         Dim cmd As New OleDb.OleDbCommand
@@ -1524,16 +1524,16 @@ L0:
 
                 Dim isSynoptic As Boolean = False
                 strtemp = ""
-                FinalDxID = ""
-                SupplReportsID = ""
-                MicropathologyID = ""
-                ClinicalHxID = ""
+                ObservationID = ""
+                AlternateID = ""
+                CodingSystem = ""
+                AlternateCodingSystem = ""
 
                 tmpValue = objHL7Parser.GetDataElementValue("OBX.4", 1, j1 + 1, iOBR, "", "")
-                MicropathologyID = objHL7Parser.GetDataElementValue("OBX.3.3", 1, j1 + 1, iOBR, "", "")
-                ClinicalHxID = objHL7Parser.GetDataElementValue("OBX.3.6", 1, j1 + 1, iOBR, "", "")
-                FinalDxID = objHL7Parser.GetDataElementValue("OBX.3.1", 1, j1 + 1, iOBR, "", "")
-                SupplReportsID = objHL7Parser.GetDataElementValue("OBX.3.4", 1, j1 + 1, iOBR, "", "")
+                CodingSystem = objHL7Parser.GetDataElementValue("OBX.3.3", 1, j1 + 1, iOBR, "", "")
+                AlternateCodingSystem = objHL7Parser.GetDataElementValue("OBX.3.6", 1, j1 + 1, iOBR, "", "")
+                ObservationID = objHL7Parser.GetDataElementValue("OBX.3.1", 1, j1 + 1, iOBR, "", "")
+                AlternateID = objHL7Parser.GetDataElementValue("OBX.3.4", 1, j1 + 1, iOBR, "", "")
                 strtemp = objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
 
                 ' OBX rows of type "CWE" are left out of the combined text.
@@ -1549,8 +1549,8 @@ L0:
 
                 ' When OBX.3.3 is "LN", the code in OBX.3.1 picks the section. Unknown codes are
                 ' added to PathTextDx.
-                If MicropathologyID = "LN" Then
-                    Select Case FinalDxID
+                If CodingSystem = "LN" Then
+                    Select Case ObservationID
                         Case "22637-3"
                             PathFinalDx = PathFinalDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
 
@@ -1590,10 +1590,10 @@ L0:
                             End If
 
                     End Select
-                ElseIf ClinicalHxID = "LN" Then
+                ElseIf AlternateCodingSystem = "LN" Then
                     ' With "LN" in OBX.3.6 the alternate code in OBX.3.4 picks the section the same
                     ' way, but a row with an unknown code is dropped.
-                    Select Case SupplReportsID
+                    Select Case AlternateID
                         Case "22637-3"
                             PathFinalDx = PathFinalDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
 
