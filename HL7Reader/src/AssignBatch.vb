@@ -26,7 +26,7 @@ Public Class AssignBatch
             DataService.assignbatch(BatchID, lstUsers.SelectedItem.value)
             ' Reached only if assignbatch returns without throwing, so a failed assignment is not
             ' logged.
-            DataService.LogUserAction(0, 0, BatchID, 14, g_UserID, "Assigned batch: " & BatchID & " to " & lstUsers.SelectedItem.value)
+            DataService.LogUserAction(0, 0, BatchID, UserAction.AssignBatchToUser, g_UserID, "Assigned batch: " & BatchID & " to " & lstUsers.SelectedItem.value)
             MsgBox("Batch : " & BatchID & " is assigned to " & lstUsers.SelectedItem.value)
             ' Close, as Mono leaves the owner disabled when a modal form is disposed after a
             ' message box.

@@ -128,7 +128,7 @@ Module globals
         DataTruncated = 2004        ' valid data item was truncated.
         ' dataaccess actions
         LoggedIn = 40
-        LogggedOut = 41
+        LoggedOut = 41
         InvalidLogin = 42
         ReportAccessed = 43
     End Enum

@@ -28,7 +28,7 @@ Public Class HoldReport
         Dim userid As String = lstUsers.SelectedItem.value
         DataService.assignreport(Me.MsgID, userid)
         DataService.MarkPathReportConsult(Me.MsgID)
-        DataService.loguseraction(Me.MsgID, 0, DataService.getimportid(Me.MsgID), 12, g_UserID, "marked for consult")
+        DataService.loguseraction(Me.MsgID, 0, DataService.getimportid(Me.MsgID), UserAction.ChangeStatus, g_UserID, "marked for consult")
         ' Owner must be the Workbench that opened this dialog, or the following lines fail.
         mainform = Owner
 

@@ -33,7 +33,7 @@ Public Class NonReportable
             Else
                 DataService.MarkPathReportReportableManually(MSGID, txtOtherReason.Text)
             End If
-            DataService.loguseraction(MSGID, 0, DataService.getimportid(MSGID), 12, g_UserID, "marked for review")
+            DataService.loguseraction(MSGID, 0, DataService.getimportid(MSGID), UserAction.ChangeStatus, g_UserID, "marked for review")
             wb.pnlHeader.ForeColor = Color.Black
             wb.lblStatus.Text = "Status: " & "Review"
             wb.btnNonReportable.Text = "Non-reportable"
@@ -47,7 +47,7 @@ Public Class NonReportable
             Else
                 DataService.MarkPathReportNonreportableManually(MSGID, txtOtherReason.Text)
             End If
-            DataService.loguseraction(MSGID, 0, DataService.getimportid(MSGID), 12, g_UserID, "marked as non-reportable")
+            DataService.loguseraction(MSGID, 0, DataService.getimportid(MSGID), UserAction.ChangeStatus, g_UserID, "marked as non-reportable")
             wb.pnlHeader.ForeColor = Color.Red
             wb.lblStatus.Text = "Status: " & "Non-reportable"
             wb.lstMessages.SelectedItems(0).SubItems(10).Text = 3

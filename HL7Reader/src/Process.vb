@@ -466,7 +466,7 @@ L0:
                         Case ExceptionHandler.AbortBatch
                             Throw New Exception("Batch aborted. See ErrorLog for detail.")
                         Case ExceptionHandler.SkipMessage
-                            DataService.loguseraction(0, 0, ImportID, 2001, g_UserID, "Message : " & j & " skipped from batch: " & strFile)
+                            DataService.loguseraction(0, 0, ImportID, UserAction.MessageSkipped, g_UserID, "Message : " & j & " skipped from batch: " & strFile)
                         Case Else
                             Dim msgaddok As Integer
                             msgaddok = DataService.AddAbstract(MSGID, g_UserID)
@@ -547,7 +547,7 @@ L0:
                             Case 1 'ExceptionHandler.AbortBatch
                                 Throw New ExceptionInvalidDataItem("")
                             Case 2 ' ExceptionHandler.SkipMessage
-                                DataService.loguseraction(0, 0, ImportID, 2001, g_UserID, "Message : " & j & " skipped from batch: " & strFile)
+                                DataService.loguseraction(0, 0, ImportID, UserAction.MessageSkipped, g_UserID, "Message : " & j & " skipped from batch: " & strFile)
 
                                 GoTo L1
                         End Select
@@ -637,9 +637,9 @@ L2:
             ' The user-action log and the e-mail come after the commit. Polled imports use action
             ' 1001 and manual ones use 11.
             If Not blnPoll Then
-                DataService.loguseraction(0, 0, ImportID, 11, g_UserID, "Imported batch: " & strFile)
+                DataService.loguseraction(0, 0, ImportID, UserAction.ImportBatchManually, g_UserID, "Imported batch: " & strFile)
             Else
-                DataService.loguseraction(0, 0, ImportID, 1001, g_UserID, "Imported from PHINMS Queue: " & strFile)
+                DataService.loguseraction(0, 0, ImportID, UserAction.ImportBatchFromPHINMS, g_UserID, "Imported from PHINMS Queue: " & strFile)
             End If
 
 
@@ -668,7 +668,7 @@ L2:
             If Not blnPoll Then
                 MsgBox("Error occurred: Transaction rolled back." & vbNewLine & ex.Message & vbCrLf & "trace=" & ierror & ", message = " & j, MsgBoxStyle.Critical, "eMaRC Plus")
             Else
-                DataService.loguseraction(0, 0, ImportID, 1002, g_UserID, "Error importing batch from PHINMS Queue: " & strFile & vbCrLf & Replace(Err.Description, "'", "''"))
+                DataService.loguseraction(0, 0, ImportID, UserAction.ImportError, g_UserID, "Error importing batch from PHINMS Queue: " & strFile & vbCrLf & Replace(Err.Description, "'", "''"))
                 SendEmail(False, ImportID, "Error importing batch from PHINMS Queue: " & strFile & vbCrLf & Err.Description)
             End If
             Import = False

@@ -32,7 +32,7 @@ Public Class User
                 ' Delete the record and log it before removing the list entry, because the log
                 ' text and the removal both read the current selection.
                 DataService.DeleteUser(lstUsers.SelectedItem.value)
-                DataService.LogUserAction(0, 0, 0, 21, g_UserID, "Deleted " & lstUsers.SelectedItem.ToString)
+                DataService.LogUserAction(0, 0, 0, UserAction.DeleteUser, g_UserID, "Deleted " & lstUsers.SelectedItem.ToString)
                 lstUsers.Items.RemoveAt(lstUsers.SelectedIndex)
             End If
         Else

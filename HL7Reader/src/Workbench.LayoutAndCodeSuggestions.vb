@@ -20,7 +20,7 @@ Partial Public Class Workbench
             If ans = MsgBoxResult.Yes Then
                 DataService.SetHL7MessageStatus(lstMessages.SelectedItems(0).Text, 0)
                 ' log this event
-                DataService.loguseraction(lstMessages.SelectedItems(0).Text(), 0, DataService.getimportid(lstMessages.SelectedItems(0).Text), 12, g_UserID, "unmarked follow-back")
+                DataService.loguseraction(lstMessages.SelectedItems(0).Text(), 0, DataService.getimportid(lstMessages.SelectedItems(0).Text), UserAction.ChangeStatus, g_UserID, "unmarked follow-back")
 
                 pnlHeader.ForeColor = Color.Black
                 lblStatus.Text = "Status: Review"
@@ -37,7 +37,7 @@ Partial Public Class Workbench
 
             ' Marking and unmarking both log action code 12. Only the message text tells them
             ' apart.
-            DataService.loguseraction(lstMessages.SelectedItems(0).Text(), 0, DataService.getimportid(lstMessages.SelectedItems(0).Text), 12, g_UserID, "marked for follow-back")
+            DataService.loguseraction(lstMessages.SelectedItems(0).Text(), 0, DataService.getimportid(lstMessages.SelectedItems(0).Text), UserAction.ChangeStatus, g_UserID, "marked for follow-back")
 
             pnlHeader.ForeColor = Color.Maroon
             lblStatus.Text = "Status: Follow-back"

@@ -457,7 +457,7 @@ Partial Public Class Workbench
             ShowDetails()
 
             'log-in view
-            DataService.loguseraction(prevmsgid, 0, importid, 43, g_UserID, " Accessed report")
+            DataService.loguseraction(prevmsgid, 0, importid, UserAction.ReportAccessed, g_UserID, " Accessed report")
 
         End If
     End Sub

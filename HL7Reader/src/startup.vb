@@ -46,7 +46,7 @@ Public Class startup
     End Sub
     Private Sub startup_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
         DataService.unlockallmessages(g_UserID)
-        DataService.loguseraction(0, 0, 0, 41, g_UserID, "User: " & g_UserID & " logged out")
+        DataService.loguseraction(0, 0, 0, UserAction.LoggedOut, g_UserID, "User: " & g_UserID & " logged out")
 
     End Sub
     Private Sub Startup_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

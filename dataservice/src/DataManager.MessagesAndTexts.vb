@@ -59,7 +59,7 @@ Partial Public Class DataManager
                         dr("Review") = dr2("recordcount")
                     Case hl7messageprocessingstatus.Complete
                         dr("Complete") = dr2("recordcount")
-                    Case 2
+                    Case ProcessStatus.Consultation
                         dr("Consult") = dr2("recordcount")
                     Case hl7messageprocessingstatus.Nonreportable
                     Case hl7messageprocessingstatus.Exported
