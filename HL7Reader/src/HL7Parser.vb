@@ -369,8 +369,7 @@ Public Class HL7Parser
         Else
             xmlNodeList = objXmlDocument.SelectNodes("hl7message/segments/" & segment)
             If xmlNodeList.Count = 0 Or xmlNodeList.Count < SegmentRepeat Then
-                ItemValueErr = "Requested segment does not exist. Parameters passed: ItemSpecifier = " & strItemSpecifier & ", GroupRepeat = " & CStr(GroupRepeat) & ", SegmentRepeat = " & CStr(SegmentRepeat)
-                Return ""
+                Return SegmentNotFound(strItemSpecifier, GroupRepeat, SegmentRepeat)
             End If
             xmlNodeList = xmlNodeList(SegmentRepeat - 1).SelectNodes("field")
         End If

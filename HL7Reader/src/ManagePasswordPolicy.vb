@@ -23,10 +23,7 @@ Public Class ManagePasswordPolicy
             Try
                 PWDPolicy.PasswordChangeDays = CInt(txtPWDChangeDays.Text)
                 PWDPolicy.PasswordHistory = CInt(txtPWDHistory.Text)
-            Catch ex As InvalidCastException
-                MsgBox("Password change days and password history boxes must hold whole numbers.")
-                Exit Sub
-            Catch ex As OverflowException
+            Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
                 MsgBox("Password change days and password history boxes must hold whole numbers.")
                 Exit Sub
             End Try
