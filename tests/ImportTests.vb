@@ -65,6 +65,7 @@ Public Class ImportRulesTests
     Public Sub AMessageBreakingAValidationRuleIsLoggedAndSkipped()
         TestDatabase.Configure("searchterms=Mark")
         TestDatabase.Scalar(globals.g_con, "update exceptionhandler set dataitemvalidation = 2")
+        TestDatabase.Scalar(globals.g_con, "insert into validationrules (dataitem, validationfunction, functionparameter, itemusage) values ('OBR.7', 'ISVALIDDATE', '', '')")
         globals.g_UserID = "admin"
         globals.Initialize()
         Dim file As String = IO.Path.GetTempFileName()
@@ -73,6 +74,7 @@ Public Class ImportRulesTests
         Assert.True(Process.Import(file, True))
 
         Assert.StartsWith("ISPRIORDATE:PID.7 value = 20991231 is not prior to", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select errormessage from errorslog where errorcode = 1")))
+        Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from errorslog where errorcode = 1")))
         Assert.Equal(0L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr where pathreportnumber = 'SP26-0001'")))
         Assert.Equal(1L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr where pathreportnumber = 'SP26-0002'")))
     End Sub
@@ -98,6 +100,39 @@ Public Class ImportRulesTests
         Assert.True(Process.Import(file, True))
 
         Assert.Contains("invasive adenocarcinoma", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select pathfinaldiagnosis from obxcombinedtexts")))
+    End Sub
+
+    <Fact>
+    Public Sub EachBatchOfAFileIsImported()
+        TestDatabase.StartProgram("searchterms=Mark")
+        Dim file As String = Messages(0, 1)
+        Dim parts() As String = IO.File.ReadAllText(file).Split(New String() {"MSH|"}, StringSplitOptions.RemoveEmptyEntries)
+        IO.File.WriteAllText(file, "FHS|^~\&|LABSYS" & vbCr & "BHS|^~\&|LABSYS|Valley Pathology" & vbCr & "MSH|" & parts(0) & "BTS|1" & vbCr &
+            "BHS|^~\&|LABSYS|Valley Pathology" & vbCr & "MSH|" & parts(1) & "BTS|1" & vbCr & "FTS|2")
+
+        Assert.True(Process.Import(file, True))
+
+        Assert.Equal(2L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr")))
+    End Sub
+
+    ''' <summary>
+    ''' A pathology study (OBR.4.1 33717-0) is coded behaviour 1 when "suspicious " stands within
+    ''' the 20 characters before a term of its coded histology, whichever term comes first and
+    ''' however near the start of the text.
+    ''' </summary>
+    <Fact>
+    Public Sub APathologyStudyIsCodedUncertainWhenItsHistologyIsCalledSuspicious()
+        TestDatabase.StartProgram("searchterms=Mark", "Autocode=yes", "IgnorePunctuationForSearch=yes",
+            "text_sections_to_search=PathFinalDiagnosis", "texts_for_autocode=PathFinalDiagnosis")
+        Dim study As String = Messages(0)
+        Dim text As String = IO.File.ReadAllText(study).Replace("11529-5^Surgical pathology study", "33717-0^Pathology study")
+        Dim diagnosis As String = "Left breast, core biopsy: invasive adenocarcinoma, moderately differentiated."
+        IO.File.WriteAllText(study, text.Replace(diagnosis, "Adenocarcinoma of the left breast."))
+        Assert.True(Process.Import(study, True))
+        IO.File.WriteAllText(study, text.Replace(diagnosis, "Carcinoma of the left breast, suspicious for adenocarcinoma."))
+        Assert.True(Process.Import(study, True))
+
+        Assert.Equal("8140|3,8140|1", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select group_concat(histology || '|' || substr(abstract, 305, 1)) from (select * from abstract order by absrefid)")))
     End Sub
 
     <Fact>

@@ -383,6 +383,8 @@ L0:
             ReDim Preserve objMessages(2)
             objMessages(1) = objText
         End If
+        ' The loop below splits each batch into objMessages, so the batches are kept apart.
+        Dim objBatches As Object = objMessages
         Try
             DataService.BeginTransaction()
             dtErrors = DataService.GetErrorsTableForAdd
@@ -394,7 +396,7 @@ L0:
             For r = 1 To imax
                 ' The leading vbCrLf lets a message at the very start of the batch match the
                 ' vbCrLf & "MSH|" separator. Piece 0 is then the batch header text.
-                objText = vbCrLf & objMessages(r)
+                objText = vbCrLf & objBatches(r)
                 objMessages = Split(objText, vbCrLf & "MSH|")
                 jmax = UBound(objMessages)
                 strbatch = objMessages(0)
@@ -1867,13 +1869,13 @@ L0:
                     SF = IDString.IndexOf(Chr(3), ST)
                     If SF >= 0 Then
                         laststring = IDString.Substring(ST + 1, SF - ST - 1)
-                        SF = laststring.IndexOf(":")
-                        laststring = laststring.Substring(SF + 1)
+                        laststring = laststring.Substring(laststring.IndexOf(":") + 1)
                         If DataService.GetHistologyByID(laststring).Substring(0, 4) = histquestionablecode Then
-                            IDString = IDString.Substring(0, ST)
-                            ' IDString is cut at the marker, so the search for "suspicious "
-                            ' covers the 20 characters before the term. A match sets behavior "1".
-                            If IDString.IndexOf("suspicious ", ST - 20, StringComparison.OrdinalIgnoreCase) >= 0 Then
+                            laststring = IDString.Substring(0, ST)
+                            ' The text is cut at the marker, so the search for "suspicious "
+                            ' covers the 20 characters before the term (fewer near the start).
+                            ' A match sets behavior "1"; else the next marker is looked at.
+                            If laststring.IndexOf("suspicious ", Math.Max(ST - 20, 0), StringComparison.OrdinalIgnoreCase) >= 0 Then
                                 Behcode = "1"
                                 Exit While
                             End If

@@ -14,7 +14,7 @@ Public Class ValidationRules
     Shared Function IsDateValue(ByVal val As String) As Boolean
         'Note that if the format of data is in YYYYMMDD, the convertion 
         'can be explicit without assuming delimiter format
-        Return IsDate(val)
+        Return IsDate(val) OrElse Date.TryParseExact(val, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, Nothing)
     End Function
 
     ''' <summary>
@@ -106,7 +106,7 @@ Public Class ValidationRules
                     End If
 
                 Case "ISVALIDDATE"
-                    If Not IsDate(Val) Then
+                    If Not IsDateValue(Val) Then
                         ErrCount += 1
                         dr("Error") = dr("dataitem") & " value = " & Val & " is not a date."
                         dr("FunctionName") = FunctionName
