@@ -86,6 +86,7 @@ Public Class TermsAndDisplayTests
 
         db.AddPreNegationTerm("ABSENCE OF")
         db.AddPostNegationTerm("WAS EXCLUDED")
+        Assert.Equal("1001|1001", Value("select prenegationid || '|' || postnegationid from baseid"))
         Assert.Equal(1, Process.HasNonnegatedCancerTerms(Pre, False))
         globals.Initialize()
         Assert.Equal(0, Process.HasNonnegatedCancerTerms(Pre, False))
@@ -155,6 +156,21 @@ Public Class TermsAndDisplayTests
 
         Dim row As DataRow = globals.DataService.GetUserSelectedAbstractFields.Select("naaccr_item_no = 70")(0)
         Assert.Equal("10|Tumor", row("sequence") & "|" & row("section"))
+    End Sub
+
+    <Fact>
+    Public Sub ASectionHeaderTakenOutWithTheFieldsButtonIsNotOfferedAsAField()
+        TestDatabase.StartProgram()
+        Dim f As New SelectAbstractFields
+        f.Show()
+        Dim offered As Integer = f.lstFields.Items.Count
+        f.lstSelectedFields.SelectedIndex = 0
+        Assert.Equal("Patient", f.lstSelectedFields.SelectedItem.ToString)
+
+        f.btnRemove.PerformClick()
+
+        Assert.Equal(offered, f.lstFields.Items.Count)
+        Assert.Equal("    Name--Last (2230) - PID.5.1", f.lstSelectedFields.Items(0).ToString)
     End Sub
 
     <Fact>

@@ -52,10 +52,13 @@ Public Class ManageFilterTerms
                 Exit Sub
             Else
                 If txtHistology.Text = "" And txtSite.Text = "" And txtBehavior.Text = "" Then
-                    MsgBox("Autocode boxes are empty. " & vbCrLf & txtSearch.Text & " will be added as a filter term only.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "eMaRC Plus")
+                    ' The term is read before the message box, whose closing activates the form
+                    ' again and so clears the boxes.
+                    Dim term As String = txtSearch.Text
+                    MsgBox("Autocode boxes are empty. " & vbCrLf & term & " will be added as a filter term only.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "eMaRC Plus")
                     ' The last argument is 1 on this filter-only path and 2 when any autocode box
                     ' has text.
-                    DataService.AddSearchTerm(txtSearch.Text, "", "", "", 1)
+                    DataService.AddSearchTerm(term, "", "", "", 1)
                 Else
                     DataService.AddSearchTerm(txtSearch.Text, txtHistology.Text, txtSite.Text, txtBehavior.Text, 2)
                 End If

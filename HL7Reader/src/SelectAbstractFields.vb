@@ -158,6 +158,9 @@ Public Class SelectAbstractFields
         For Each item As ListItem In lstSelectedFields.SelectedItems
             Dim dr As DataRow
             Dim nmi As ListItem = item
+            ' A section header has no field row and is not offered as a field; it only leaves
+            ' the list, as with btnREmoveSection.
+            If nmi.Value = "" Then Continue For
             dr = dtSelectedFields.NewRow()
             dr.Item("NAACCR_Item_no") = nmi.Value
             ' The deleted row is dropped from the table by AcceptChanges below, so Save never

@@ -533,7 +533,7 @@ Partial Public Class DataManager
         If Not m_oTran Is Nothing Then
             Command.Transaction = m_oTran
         End If
-        Dim ID As Integer = GetUpdatePostnegationID()
+        Dim ID As Integer = GetUpdatePrenegationID()
         ' The ID is built into the SQL text, and only the term goes through a parameter.
         Command.CommandText = "insert into prenegation (id, term, length) values (" & ID.ToString & ", ?," & Len(Term).ToString & ")"
         Command.Parameters.AddWithValue("?", If(Term, ""))
