@@ -31,30 +31,38 @@ Partial Public Class DataManager
         Dim cmd As New OleDb.OleDbCommand
         cmd.Connection = m_con
 
-        ' Every existing rule is deleted first. No transaction is set, so if an insert fails, the
-        ' rows before it stay saved and the rest are lost.
-        cmd.CommandText = "delete from validationrules"
-        cmd.ExecuteNonQuery()
+        ' Every existing rule is deleted first, in one transaction with the inserts, so if an
+        ' insert fails, every change is rolled back and the saved rules stay as they were.
+        Dim oTran As OleDb.OleDbTransaction = m_con.BeginTransaction()
+        cmd.Transaction = oTran
+        Try
+            cmd.CommandText = "delete from validationrules"
+            cmd.ExecuteNonQuery()
 
-        For Each dr As DataRow In dt.Rows
-            ' Rows whose dataitem is null are dropped, not saved.
-            If Not IsDBNull(dr.Item("dataitem")) Then
-                cmd.CommandText = "insert into validationrules (dataitem, validationfunction, functionparameter, itemusage) " & _
-                    "values (?, ?, ?, ?)"
-                ' OleDb binds ? placeholders by position, not by name. The AddWithValue calls must
-                ' stay in the column-list order.
-                cmd.Parameters.Clear()
-                cmd.Parameters.AddWithValue("@dataitem", "" & dr("dataitem"))
-                cmd.Parameters.AddWithValue("@validationfunction", "" & dr("validationfunction"))
-                ' The source columns "Parameter" and "Usage" map to functionparameter and
-                ' itemusage.
-                cmd.Parameters.AddWithValue("@functionparameter", "" & dr("Parameter"))
-                cmd.Parameters.AddWithValue("@itemusage", "" & IIf(IsDBNull(dr("usage")), "", dr("Usage")))
-                cmd.ExecuteNonQuery()
-            End If
-        Next
-
-        cmd.Dispose()
+            For Each dr As DataRow In dt.Rows
+                ' Rows whose dataitem is null are dropped, not saved.
+                If Not IsDBNull(dr.Item("dataitem")) Then
+                    cmd.CommandText = "insert into validationrules (dataitem, validationfunction, functionparameter, itemusage) " & _
+                        "values (?, ?, ?, ?)"
+                    ' OleDb binds ? placeholders by position, not by name. The AddWithValue calls must
+                    ' stay in the column-list order.
+                    cmd.Parameters.Clear()
+                    cmd.Parameters.AddWithValue("@dataitem", "" & dr("dataitem"))
+                    cmd.Parameters.AddWithValue("@validationfunction", "" & dr("validationfunction"))
+                    ' The source columns "Parameter" and "Usage" map to functionparameter and
+                    ' itemusage.
+                    cmd.Parameters.AddWithValue("@functionparameter", "" & dr("Parameter"))
+                    cmd.Parameters.AddWithValue("@itemusage", "" & IIf(IsDBNull(dr("usage")), "", dr("Usage")))
+                    cmd.ExecuteNonQuery()
+                End If
+            Next
+            oTran.Commit()
+        Catch
+            oTran.Rollback()
+            Throw
+        Finally
+            cmd.Dispose()
+        End Try
     End Function
 
     Public Function GetValidationRules() As DataTable
