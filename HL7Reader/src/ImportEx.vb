@@ -316,7 +316,7 @@ Public Class ImportEx
 
         ' The list follows "obr.pathid,", so at least one qualifying datamap row is needed, and
         ' each name must resolve to exactly one column across the joined tables.
-        Dim Adapter = New OleDbDataAdapter("select obr.pathid, " & txt & " from msh, pid, orc, obr, pv1 where msh.msgid = pid.msgid and pid.msgid = obr.pathid and obr.pathid = orc.pathid and pv1.msgid = msh.msgid and msh.msgid = ?", conn)
+        Dim Adapter = New OleDbDataAdapter("select obr.pathid, " & txt & " from msh, pid, orc, obr, pv1 where msh.msgid = pid.msgid and pid.msgid = obr.msgid and obr.pathid = orc.pathid and pv1.msgid = msh.msgid and msh.msgid = ?", conn)
         Adapter.SelectCommand.Parameters.AddWithValue("@msgid", ListView1.SelectedItems(0).SubItems(1).Text)
         Dim dataSet As New DataSet
         Dim tableStyle As New DataGridTableStyle
@@ -335,6 +335,7 @@ Public Class ImportEx
         tableStyle.MappingName = "abstracts"
         DataGrid1.TableStyles.Clear()
         DataGrid1.TableStyles.Add(tableStyle)
+        conn.Close()
 
     End Function
 
@@ -564,6 +565,7 @@ Public Class ImportEx
             lastpath = r("pathid")
         End While
         r.Close()
+        conn.Close()
 
         Return rtf.ToString()
     End Function

@@ -163,9 +163,9 @@ Public Class RTF
             sb.Append("\trowd\trautofit1\intbl")
             row = table.GetRow(i)
             For Each cell In row
-                ' Each cell's right boundary is c twips, so a three-cell row gets boundaries at 1,
-                ' 2 and 3.
-                sb.Append("\cellx" & c)
+                ' Each cell is one inch (1440 twips) wide, so a three-cell row gets right
+                ' boundaries at 1440, 2880 and 4320.
+                sb.Append("\cellx" & c * 1440)
                 c += 1
             Next
             c = 1
@@ -179,7 +179,7 @@ Public Class RTF
             ' The row definition is written again before \row with the same cell boundaries.
             sb.Append("{\trowd\trautofit1\intbl")
             For Each cell In row
-                sb.Append("\cellx" & c)
+                sb.Append("\cellx" & c * 1440)
                 c += 1
             Next
             sb.Append("\row }")
