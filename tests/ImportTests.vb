@@ -105,10 +105,9 @@ Public Class ImportRulesTests
     <Fact>
     Public Sub EachBatchOfAFileIsImported()
         TestDatabase.StartProgram("searchterms=Mark")
-        Dim file As String = Messages(0, 1)
-        Dim parts() As String = IO.File.ReadAllText(file).Split(New String() {"MSH|"}, StringSplitOptions.RemoveEmptyEntries)
-        IO.File.WriteAllText(file, "FHS|^~\&|LABSYS" & vbCr & "BHS|^~\&|LABSYS|Valley Pathology" & vbCr & "MSH|" & parts(0) & "BTS|1" & vbCr &
-            "BHS|^~\&|LABSYS|Valley Pathology" & vbCr & "MSH|" & parts(1) & "BTS|1" & vbCr & "FTS|2")
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, "FHS|^~\&|LABSYS" & vbCr & "BHS|^~\&|LABSYS|Valley Pathology" & vbCr & IO.File.ReadAllText(Messages(0)) & "BTS|1" & vbCr &
+            "BHS|^~\&|LABSYS|Valley Pathology" & vbCr & IO.File.ReadAllText(Messages(1)) & "BTS|1" & vbCr & "FTS|2")
 
         Assert.True(Process.Import(file, True))
 

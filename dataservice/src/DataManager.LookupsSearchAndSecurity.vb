@@ -241,8 +241,8 @@ Partial Public Class DataManager
 
     Public Shared Function GetAudit(ByVal DateFrom As Date, ByVal DateTo As Date, ByVal UserID As String) As DataTable
         DateTo = DateTo.AddHours(24)
-        Dim q As String = If(m_con.ConnectionString.IndexOf("Jet") > 1, "#", "'")
-        Dim da As New OleDbDataAdapter("select LOGID, MSGID AS RECORDID, ABSREFID, USERID, COMMENT AS EVENT, DATETIMESTAMP from useractionlog where datetimestamp >= " & q & DateFrom & q & " and datetimestamp <= " & q & DateTo & q & " and userid = '" & Replace(UserID, "'", "''") & "'", m_con)
+        Dim DateDelimiter As String = If(m_con.ConnectionString.IndexOf("Jet") > 1, "#", "'")
+        Dim da As New OleDbDataAdapter("select LOGID, MSGID AS RECORDID, ABSREFID, USERID, COMMENT AS EVENT, DATETIMESTAMP from useractionlog where datetimestamp >= " & DateDelimiter & DateFrom & DateDelimiter & " and datetimestamp <= " & DateDelimiter & DateTo & DateDelimiter & " and userid = '" & Replace(UserID, "'", "''") & "'", m_con)
         Dim dt As New DataTable
         da.Fill(dt)
         da.Dispose()
