@@ -27,6 +27,7 @@ Public Class ImportTests
         Assert.Equal("1", Value("select reportabilitystatus from hl7messages where msgid = " & breast))
         Assert.Equal("C509", Value("select site from abstract where msgid = " & breast))
         Assert.Equal("8140", Value("select histology from abstract where msgid = " & breast))
+        Assert.Contains("<font color='red'>adenocarcinoma</font>", Value("select pathfinaldiagnosis_html from obxcombinedtexts where msgid = " & breast))
         Assert.Equal("3", Value("select reportabilitystatus from hl7messages where msgid = (select msgid from obr where pathreportnumber = 'SP26-0002')"))
         Assert.Equal("Missing required data item PID.5.1", Value("select errormessage from errorslog where errorcode = 2 and msgid = (select msgid from obr where pathreportnumber = 'SP26-0003')"))
     End Sub
@@ -112,6 +113,23 @@ Public Class ImportRulesTests
         Assert.True(Process.Import(file, True))
 
         Assert.Equal(2L, CLng(TestDatabase.Scalar(globals.g_con, "select count(*) from obr")))
+    End Sub
+
+    ''' <summary>
+    ''' A second ORC/OBR group is searched and stored with its own text only: its benign nevus adds no
+    ''' term to the first group's adenocarcinoma.
+    ''' </summary>
+    <Fact>
+    Public Sub EachOBRGroupOfAMessageIsSearchedAndStoredWithItsOwnText()
+        TestDatabase.StartProgram("searchterms=Mark", "IgnorePunctuationForSearch=yes", "text_sections_to_search=PathFinalDiagnosis")
+        Dim file As String = Messages(0)
+        IO.File.AppendAllText(file, "ORC|RE" & vbCr & "OBR|2||SP26-0009^VP" & vbCr & "OBX|1|TX|22637-3^Final Diagnosis^LN||Skin, shave biopsy: benign nevus.||||||F" & vbCr)
+
+        Assert.True(Process.Import(file, True))
+
+        Assert.Equal("1", Convert.ToString(TestDatabase.Scalar(globals.g_con, "select totalcancerterms from hl7messages")))
+        Assert.Equal(vbCrLf & "Left breast, core biopsy: invasive adenocarcinoma, moderately differentiated.|" & vbCrLf & "Skin, shave biopsy: benign nevus.",
+                     Convert.ToString(TestDatabase.Scalar(globals.g_con, "select group_concat(pathfinaldiagnosis, '|') from (select * from obxcombinedtexts order by pathid)")))
     End Sub
 
     ''' <summary>

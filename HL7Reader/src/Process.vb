@@ -33,14 +33,6 @@ Module Process
         ihist = 0
         isite = 0
         Nonreportables = 0
-        PathFinalDx = ""
-        PathTextDx = ""
-        PathClinicalHx = ""
-        PathNatureOfSpec = ""
-        Grosspathology = ""
-        Micropathology = ""
-        CommentSection = ""
-        SupplReports = ""
 
         ' Each ReDim gives upper bound iCount, which is iCount + 1 slots. Only 0 to iCount - 1 are
         ' filled, and WriteCombinedText reads slot iPathReport - 1.
@@ -53,6 +45,15 @@ Module Process
         If m_SearchTerms <> "NoSearch" Then
 
             For i = 0 To iCount - 1
+                ' GetCombinedText appends, so each group starts from empty sections.
+                PathFinalDx = ""
+                PathTextDx = ""
+                PathClinicalHx = ""
+                PathNatureOfSpec = ""
+                Grosspathology = ""
+                Micropathology = ""
+                CommentSection = ""
+                SupplReports = ""
                 batchcode = objHL7Parser.GetDataElementValue("OBR.3.1", 1, 1, 1, "", "")
                 GetCombinedText(objHL7Parser, "GROUP1", i + 1, PathFinalDx, PathTextDx, PathClinicalHx, PathNatureOfSpec, Grosspathology, Micropathology, CommentSection, SupplReports)
 
@@ -266,8 +267,8 @@ L0:
 
             Next
 
-            ' WriteCombinedText reads the module globals filled above: g_Group1Text, g_Group2Text
-            ' and the parsed-text arrays.
+            ' WriteCombinedText reads the group's text again from the parser, and the module globals
+            ' filled above: g_Group1Text, g_Group2Text and the parsed-text arrays.
             WriteCombinedText(objHL7Parser, i + 1, j1, MSGID)
         Next
         If blnError Then
@@ -1382,7 +1383,10 @@ L0:
         ' From here on, a missing array element, for example text with fewer than eight sections,
         ' leaves that column unset instead of stopping the write.
         On Error Resume Next
-        OBRTextArray = Split(g_Group1Text, Chr(11))
+        ' g_Group1Text holds the last group's text, so each group's own is read here.
+        GetCombinedText(objHL7Parser, "GROUP1", iPathReport, PathFinalDx, PathTextDx, PathClinicalHx, PathNatureOfSpec, Grosspathology, Micropathology, CommentSection, SupplReports)
+        OBRTextArray = Split(PathFinalDx & vbVerticalTab & " " & PathTextDx & vbVerticalTab & " " & PathClinicalHx & vbVerticalTab & " " & PathNatureOfSpec & vbVerticalTab & " " & Grosspathology _
+               & vbVerticalTab & " " & Micropathology & vbVerticalTab & " " & CommentSection & vbVerticalTab & " " & SupplReports, Chr(11))
 
         If g_Group1Text <> "" Then
             dr2 = dtCombinedText.NewRow
@@ -1438,6 +1442,14 @@ L0:
                 If Not ReportableTextSection("PathSupplReports") Then
                     SupplReports = OBRTextArray(7)
                 End If
+                dr2("PathFinalDiagnosis_html") = PathFinalDx
+                dr2("PathTextDiagnosis_html") = PathTextDx
+                dr2("PathClinicalHistory_html") = PathClinicalHx
+                dr2("PathNatureOfSpecimen_html") = PathNatureOfSpec
+                dr2("PathGrossPathology_html") = Grosspathology
+                dr2("PathMicroPathology_html") = Micropathology
+                dr2("PathCommentSection_html") = CommentSection
+                dr2("PathSupplReports_html") = SupplReports
                 ' searchtermid is set only when the term search produced text with IDs.
                 dr2("searchtermid") = strtemp
 
@@ -1531,15 +1543,15 @@ L0:
                 CodingSystem = ""
                 AlternateCodingSystem = ""
 
-                tmpValue = objHL7Parser.GetDataElementValue("OBX.4", 1, j1 + 1, iOBR, "", "")
-                CodingSystem = objHL7Parser.GetDataElementValue("OBX.3.3", 1, j1 + 1, iOBR, "", "")
-                AlternateCodingSystem = objHL7Parser.GetDataElementValue("OBX.3.6", 1, j1 + 1, iOBR, "", "")
-                ObservationID = objHL7Parser.GetDataElementValue("OBX.3.1", 1, j1 + 1, iOBR, "", "")
-                AlternateID = objHL7Parser.GetDataElementValue("OBX.3.4", 1, j1 + 1, iOBR, "", "")
-                strtemp = objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                tmpValue = objHL7Parser.GetDataElementValue("OBX.4", iOBR, j1 + 1, 1, "", "")
+                CodingSystem = objHL7Parser.GetDataElementValue("OBX.3.3", iOBR, j1 + 1, 1, "", "")
+                AlternateCodingSystem = objHL7Parser.GetDataElementValue("OBX.3.6", iOBR, j1 + 1, 1, "", "")
+                ObservationID = objHL7Parser.GetDataElementValue("OBX.3.1", iOBR, j1 + 1, 1, "", "")
+                AlternateID = objHL7Parser.GetDataElementValue("OBX.3.4", iOBR, j1 + 1, 1, "", "")
+                strtemp = objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                 ' OBX rows of type "CWE" are left out of the combined text.
-                If objHL7Parser.GetDataElementValue("OBX.2", 1, j1 + 1, iOBR, "", "") = "CWE" Then
+                If objHL7Parser.GetDataElementValue("OBX.2", iOBR, j1 + 1, 1, "", "") = "CWE" Then
                     isSynoptic = True
                     'Synoptic text is not combined
                 End If
@@ -1554,40 +1566,40 @@ L0:
                 If CodingSystem = "LN" Then
                     Select Case ObservationID
                         Case "22637-3"
-                            PathFinalDx = PathFinalDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathFinalDx = PathFinalDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "33746-9"
-                            PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22636-5"
-                            PathClinicalHx = PathClinicalHx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathClinicalHx = PathClinicalHx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22633-2"
-                            PathNatureOfSpec = PathNatureOfSpec & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathNatureOfSpec = PathNatureOfSpec & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22634-0"
-                            Grosspathology = Grosspathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            Grosspathology = Grosspathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                         Case "22635-7"
-                            Micropathology = Micropathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            Micropathology = Micropathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                         Case "22638-1"
-                            CommentSection = CommentSection & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            CommentSection = CommentSection & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                         Case "22639-9"
-                            SupplReports = SupplReports & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            SupplReports = SupplReports & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                         Case Else
 
                             If PathTextDx <> "" Then
-                                PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                                PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                             Else
-                                PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                                PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                             End If
 
@@ -1597,43 +1609,43 @@ L0:
                     ' way, but a row with an unknown code is dropped.
                     Select Case AlternateID
                         Case "22637-3"
-                            PathFinalDx = PathFinalDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathFinalDx = PathFinalDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "33746-9"
-                            PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22636-5"
-                            PathClinicalHx = PathClinicalHx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathClinicalHx = PathClinicalHx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22633-2"
-                            PathNatureOfSpec = PathNatureOfSpec & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            PathNatureOfSpec = PathNatureOfSpec & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22634-0"
-                            Grosspathology = Grosspathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            Grosspathology = Grosspathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22635-7"
-                            Micropathology = Micropathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            Micropathology = Micropathology & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
 
                         Case "22638-1"
-                            CommentSection = CommentSection & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            CommentSection = CommentSection & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                         Case "22639-9"
-                            SupplReports = SupplReports & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                            SupplReports = SupplReports & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
 
                     End Select
                 Else
 
                     ' Rows with neither "LN" marker go to PathTextDx.
                     If PathTextDx <> "" Then
-                        PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                        PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
                     Else
-                        PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", 1, j1 + 1, iOBR, "", "")
+                        PathTextDx = PathTextDx & vbCrLf & objHL7Parser.GetDataElementValue("OBX.5", iOBR, j1 + 1, 1, "", "")
                     End If
                     IndentText(PathTextDx, tmpValue)
                 End If
